@@ -1,0 +1,7 @@
+''' <summary>
+''' View model for the main window; adds nothing to clsViewModelBase.
+''' </summary>
+Public Class clsVMMainWindow
+    Inherits clsViewModelBase
+
+End Class
