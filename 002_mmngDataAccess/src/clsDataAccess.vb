@@ -816,7 +816,7 @@ Public Class clsDataAccess
                     Dim item_elem As XElement = New XElement("ITEM")
                     item_elem.Add(New XAttribute("OBJECT_ID", dtVideo.Rows(i)("OBJECT_ID")))
                     Dim THUMBNAIL_INFO As XElement = New XElement("THUMBNAIL_INFO")
-                    THUMBNAIL_INFO.Add(RepNullInt(dtVideo.Rows(i)("THUMBNAIL_INFO"), 0))
+                    THUMBNAIL_INFO.Add(RepNullStr(dtVideo.Rows(i)("THUMBNAIL_INFO"), "0"))
                     item_elem.Add(THUMBNAIL_INFO)
                     doc_elem.Add(item_elem)
                 End If
@@ -874,19 +874,21 @@ Public Class clsDataAccess
             doc_elem = New XElement("CATEGORY")
             doc_root.Add(doc_elem)
             For i As Integer = 0 To dtCategory.Rows.Count - 1
-                Dim item_elem As XElement = New XElement("ITEM")
-                item_elem.Add(New XAttribute("GROUP_CATEGORY_KIND", dtCategory.Rows(i)("GROUP_CATEGORY_KIND")))
-                item_elem.Add(New XAttribute("GROUP_CATEGORY_ID", dtCategory.Rows(i)("GROUP_CATEGORY_ID")))
+                If dtCategory.Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim item_elem As XElement = New XElement("ITEM")
+                    item_elem.Add(New XAttribute("GROUP_CATEGORY_KIND", dtCategory.Rows(i)("GROUP_CATEGORY_KIND")))
+                    item_elem.Add(New XAttribute("GROUP_CATEGORY_ID", dtCategory.Rows(i)("GROUP_CATEGORY_ID")))
 
-                Dim GROUP_CATEGORY_NAME As XElement = New XElement("GROUP_CATEGORY_NAME")
-                GROUP_CATEGORY_NAME.Add(RepNullStr(dtCategory.Rows(i)("GROUP_CATEGORY_NAME"), ""))
-                item_elem.Add(GROUP_CATEGORY_NAME)
+                    Dim GROUP_CATEGORY_NAME As XElement = New XElement("GROUP_CATEGORY_NAME")
+                    GROUP_CATEGORY_NAME.Add(RepNullStr(dtCategory.Rows(i)("GROUP_CATEGORY_NAME"), ""))
+                    item_elem.Add(GROUP_CATEGORY_NAME)
 
-                Dim SORT_NO As XElement = New XElement("SORT_NO")
-                SORT_NO.Add(RepNullInt(dtCategory.Rows(i)("SORT_NO"), 0))
-                item_elem.Add(SORT_NO)
+                    Dim SORT_NO As XElement = New XElement("SORT_NO")
+                    SORT_NO.Add(RepNullInt(dtCategory.Rows(i)("SORT_NO"), 0))
+                    item_elem.Add(SORT_NO)
 
-                doc_elem.Add(item_elem)
+                    doc_elem.Add(item_elem)
+                End If
             Next
             dtCategory.AcceptChanges()
 
@@ -894,15 +896,17 @@ Public Class clsDataAccess
             doc_elem = New XElement("FREE_ITEM")
             doc_root.Add(doc_elem)
             For i As Integer = 0 To dtFreeItem.Rows.Count - 1
-                Dim item_elem As XElement = New XElement("ITEM")
-                item_elem.Add(New XAttribute("FREE_ITEM_ID", dtFreeItem.Rows(i)("FREE_ITEM_ID")))
-                Dim FREE_ITEM_NAME As XElement = New XElement("FREE_ITEM_NAME")
-                FREE_ITEM_NAME.Add(RepNullStr(dtFreeItem.Rows(i)("FREE_ITEM_NAME"), ""))
-                item_elem.Add(FREE_ITEM_NAME)
-                Dim SORT_NO As XElement = New XElement("SORT_NO")
-                SORT_NO.Add(RepNullInt(dtFreeItem.Rows(i)("SORT_NO"), 0))
-                item_elem.Add(SORT_NO)
-                doc_elem.Add(item_elem)
+                If dtFreeItem.Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim item_elem As XElement = New XElement("ITEM")
+                    item_elem.Add(New XAttribute("FREE_ITEM_ID", dtFreeItem.Rows(i)("FREE_ITEM_ID")))
+                    Dim FREE_ITEM_NAME As XElement = New XElement("FREE_ITEM_NAME")
+                    FREE_ITEM_NAME.Add(RepNullStr(dtFreeItem.Rows(i)("FREE_ITEM_NAME"), ""))
+                    item_elem.Add(FREE_ITEM_NAME)
+                    Dim SORT_NO As XElement = New XElement("SORT_NO")
+                    SORT_NO.Add(RepNullInt(dtFreeItem.Rows(i)("SORT_NO"), 0))
+                    item_elem.Add(SORT_NO)
+                    doc_elem.Add(item_elem)
+                End If
             Next
             dtFreeItem.AcceptChanges()
 
