@@ -155,6 +155,7 @@ Public Class clsVMDataMenteWindows
         Dim intLoop As Integer
 
         strTitle = objMmngModel.RetuenSetValue("TITLE")
+        OnPropertyChanged("Title")
 
         'F11区分一覧作成
         ocCategory1.Clear()
@@ -304,6 +305,7 @@ Public Class clsVMDataMenteWindows
             objCategory1Row("カテゴリID") = objMmngModel.GetNewCategoryId("GROUP_CATEGORY1")
             objCategory1Row("カテゴリ名") = objCat1SelectItem.CategoryName
             objCategory1Row("ソート") = objCat1SelectItem.SortNo
+            objCategory1Row.EndEdit()
 
             objCat1SelectItem.GroupCategoryKind = "GROUP_CATEGORY1"
             ' The new ID is copied back so later edits of the same row take the update path and do
@@ -452,6 +454,7 @@ Public Class clsVMDataMenteWindows
             objFreeItemRow("自由項目ID") = objMmngModel.GetNewFreeItemId()
             objFreeItemRow("自由項目名称") = objFreeItemSelectItem.FreeItemName
             objFreeItemRow("ソート") = objFreeItemSelectItem.SortNo
+            objFreeItemRow.EndEdit()
 
             ' Copying the ID back makes the next save of this row an update instead of a second
             ' insert.
