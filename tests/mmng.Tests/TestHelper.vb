@@ -12,7 +12,6 @@ Imports Xunit
 Friend Module TestHelper
 
     Private objLock As New Object
-    Private thCloser As Thread
     Private lstSeenForms As New List(Of Form)
     Private lstTitles As New List(Of String)
 
@@ -64,7 +63,7 @@ Friend Module TestHelper
     ''' （どのテストも最初にこのモジュールを使うので、その時に一度だけ動く）
     ''' </summary>
     Sub New()
-        thCloser = New Thread(AddressOf CloseForms)
+        Dim thCloser As New Thread(AddressOf CloseForms)
         thCloser.IsBackground = True
         thCloser.Start()
     End Sub
