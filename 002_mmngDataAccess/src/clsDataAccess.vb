@@ -964,7 +964,7 @@ Public Class clsDataAccess
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "XML作成中エラー")
-            Return 0
+            Return -1
         End Try
 
         Try
@@ -977,7 +977,7 @@ Public Class clsDataAccess
             sw.Close()
         Catch ex2 As Exception
             MsgBox(ex2.Message, MsgBoxStyle.Information, "XMLファイル作成中エラー")
-            Return 0
+            Return -1
         End Try
         Return 0
     End Function

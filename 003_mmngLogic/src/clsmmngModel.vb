@@ -1039,6 +1039,7 @@ Public Class clsmmngModel
         ' returned. If the row exists but the object is not in ObjectList, the stored angle
         ' becomes 0.
         Dim queryRow = From O In myobjXmlData.ObjectDataTable.AsEnumerable
+                       Where O.RowState <> DataRowState.Deleted
                        Where O.Field(Of Long)("OBJECT_ID") = p_intObjectId
         Dim queryObject As IEnumerable(Of clsObject)
         For Each drObject As DataRow In queryRow
@@ -1109,6 +1110,7 @@ Public Class clsmmngModel
         ' Updates the first stored row of this kind and ID, or adds one if there is none, so new
         ' and existing categories are saved alike.
         Dim queryCategory = From C In myobjXmlData.CategoryDataTable.AsEnumerable
+                            Where C.RowState <> DataRowState.Deleted
                             Where C.Field(Of String)("GROUP_CATEGORY_KIND") = p_strGroupCategoryKind And C.Field(Of Integer)("GROUP_CATEGORY_ID") = p_intGroupCategoryId
         For Each drCategory As DataRow In queryCategory
             drCategory("GROUP_CATEGORY_NAME") = drvCategory("カテゴリ名")
@@ -1136,7 +1138,7 @@ Public Class clsmmngModel
     ''' <remarks></remarks>
     Public Function GetNewCategoryId(ByVal p_strCategoryKind As String) As Integer
         Dim intNewId As Integer
-        Dim queryCategory = From C In myobjXmlData.CategoryDataTable.AsEnumerable
+        Dim queryCategory = From C In New DataView(myobjXmlData.CategoryDataTable).ToTable.AsEnumerable
                             Where C.Field(Of String)("GROUP_CATEGORY_KIND") = p_strCategoryKind
                             Order By C.Field(Of Integer)("GROUP_CATEGORY_ID") Descending
         ' One more than the highest ID of this kind, or 1 when the kind has none. IDs are numbered
@@ -1260,6 +1262,7 @@ Public Class clsmmngModel
         Dim drNew As DataRow
         ' Updates the first stored row with this ID, or adds one if there is none.
         Dim queryFreeItem = From C In myobjXmlData.FreeItemDataTable.AsEnumerable
+                            Where C.RowState <> DataRowState.Deleted
                             Where C.Field(Of Integer)("FREE_ITEM_ID") = p_intFreeItemId
         For Each drFreeItem As DataRow In queryFreeItem
             drFreeItem("FREE_ITEM_NAME") = drvFreeItem("自由項目名称")
@@ -1287,7 +1290,7 @@ Public Class clsmmngModel
         ' One more than the highest ID, or 1 when there are none. The value passes through
         ' Integer, so it must stay within Int32.
         Dim intNewId As Integer
-        Dim queryFreeItem = From C In myobjXmlData.FreeItemDataTable.AsEnumerable
+        Dim queryFreeItem = From C In New DataView(myobjXmlData.FreeItemDataTable).ToTable.AsEnumerable
                             Order By C.Field(Of Integer)("FREE_ITEM_ID") Descending
         intNewId = 1
         For Each drFreeItem As DataRow In queryFreeItem

@@ -94,4 +94,12 @@ Public Class DataFileTests
         Assert.Equal("1", objReopened.RetuenSetValue("RING_READ_END"))
     End Sub
 
+    <Fact>
+    Public Sub SaveXml_ToAMissingFolder_Returns0AfterTheMessage()
+        Dim objModel = OpenModel(CopySample())
+        Dim intCount As Integer = MsgBoxCount("XMLファイル作成中エラー")
+        Assert.Equal(0, CInt(objModel.SaveXml(Path.Combine(NewTempDir(), "none", "copy.xml"))))
+        WaitForMsgBox("XMLファイル作成中エラー", intCount + 1)
+    End Sub
+
 End Class

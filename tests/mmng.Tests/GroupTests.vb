@@ -86,4 +86,16 @@ Public Class GroupTests
         Assert.Empty(objReopened.PictureList)
     End Sub
 
+    <Fact>
+    Public Sub DelGroup_ThenRotateAnObjectThatIsLeft_IsSaved()
+        Dim objModel = OpenModel(CopySample())
+        objModel.DelGroup(1)
+        objModel.SetObjectList("2", "")
+        Assert.Equal(90, CInt(objModel.RotateAngle(2, "right")))
+
+        Dim objReopened = SaveAndReopen(objModel)
+        objReopened.SetObjectList("2", "")
+        Assert.Equal(90, objReopened.ObjectList.Single().ThumbnailAngle)
+    End Sub
+
 End Class

@@ -78,4 +78,47 @@ Public Class MasterDataTests
         Assert.Equal({"あとで見る1"}, FreeItemNames(objReopened))
     End Sub
 
+    <Fact>
+    Public Sub Category1_DeleteFromFileThenRenameAndAdd_SurvivesSaveAndReopen()
+        Dim objModel = OpenModel(CopySample())
+        ' ファイルから読んだ分類を削除した後で、別の分類の変更と新規追加をする
+        objModel.DelCategory(CATEGORY1, 1)
+
+        objModel.Category1DataView.RowFilter = "カテゴリ種別='" & CATEGORY1 & "' AND カテゴリID=2"
+        objModel.Category1DataView(0)("カテゴリ名") = "学校行事"
+        objModel.Category1DataView.RowFilter = ""
+        objModel.UpCategory(CATEGORY1, 2)
+
+        Dim drvNew As DataRowView = objModel.Category1DataView.AddNew
+        drvNew("カテゴリ種別") = CATEGORY1
+        drvNew("カテゴリID") = objModel.GetNewCategoryId(CATEGORY1)
+        drvNew("カテゴリ名") = "記念日"
+        drvNew("ソート") = 2
+        drvNew.EndEdit()
+        objModel.UpCategory(CATEGORY1, CLng(drvNew("カテゴリID")))
+
+        Dim objReopened = SaveAndReopen(objModel)
+        Assert.Equal({"学校行事1", "記念日2"}, CategoryNames(objReopened))
+    End Sub
+
+    <Fact>
+    Public Sub FreeItem_DeleteFromFileThenAddAndRename_SurvivesSaveAndReopen()
+        Dim objModel = OpenModel(CopySample())
+        objModel.DelFreeItem(1)
+
+        ' 削除したIDは再び払い出される
+        Dim drvNew As DataRowView = objModel.FreeItemDataView.AddNew
+        drvNew("自由項目ID") = objModel.GetNewFreeItemId()
+        drvNew("自由項目名称") = "あとで見る"
+        drvNew("ソート") = 1
+        drvNew.EndEdit()
+        objModel.UpFreeItem(CLng(drvNew("自由項目ID")))
+
+        objModel.FreeItemDataView(0)("自由項目名称") = "大好き"
+        objModel.UpFreeItem(CLng(drvNew("自由項目ID")))
+
+        Dim objReopened = SaveAndReopen(objModel)
+        Assert.Equal({"大好き1"}, FreeItemNames(objReopened))
+    End Sub
+
 End Class
