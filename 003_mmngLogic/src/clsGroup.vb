@@ -189,7 +189,7 @@ Public Class clsGroup
             ' Lengths count characters (UTF-16 code units), not bytes.
             If strGroupMemo.Count > 255 Then
                 'エラーコレクションに登録
-                strDicErrors.Add("GroupName", "メモ２５５文字以内で入力してください。")
+                strDicErrors.Add("GroupMemo", "メモ２５５文字以内で入力してください。")
             End If
         Catch ex As Exception
             ' Any exception ends the checks early. DicErrors then keeps only the errors added

@@ -182,9 +182,14 @@ Public Class clsImport
 
         'フォルダパス設定からファイルリスト取得
         If strImportMethod = "0" Then
-            ' Method "0" scans only the files directly inside ImportPath, because SearchFiles does
-            ' not recurse. Any method other than "0" or "1" scans nothing and reports zero files.
+            ' Method "0" scans the files inside ImportPath and inside every folder below it, one
+            ' folder per SearchFiles call. Any method other than "0" or "1" scans nothing and
+            ' reports zero files.
             SearchFiles(strImportPath)
+            '配下のすべてのフォルダ毎にファイル検索を呼ぶ
+            For Each strFolder In IO.Directory.EnumerateDirectories(strImportPath, "*", IO.SearchOption.AllDirectories)
+                SearchFiles(strFolder)
+            Next
         ElseIf strImportMethod = "1" Then
             '直下のフォルダを取得
             Dim strDirList As IEnumerable(Of String)

@@ -164,12 +164,12 @@ Public Class clsmmngModel
         '■ カテゴリ一次 DataTable(dtCategory1Table)の設定
         dtCategory1Table = New DataTable
         dtCategory1Table.Clear()
-        ' These columns are created without a DataType, so they hold strings. Filters on them
-        ' quote the value, and a view sort on ソート is textual, which puts 10 before 2.
+        ' ソート is Int32, so a view sort on it is numeric and puts 2 before 10. The other columns
+        ' are created without a DataType and hold strings.
         Dim dcCol1 As DataColumn = New DataColumn("カテゴリ種別")
         Dim dcCol2 As DataColumn = New DataColumn("カテゴリID")
         Dim dcCol3 As DataColumn = New DataColumn("カテゴリ名")
-        Dim dcCol4 As DataColumn = New DataColumn("ソート")
+        Dim dcCol4 As DataColumn = New DataColumn("ソート", Type.GetType("System.Int32"))
         dtCategory1Table.Columns.Add(dcCol1)
         dtCategory1Table.Columns.Add(dcCol2)
         dtCategory1Table.Columns.Add(dcCol3)
@@ -181,7 +181,7 @@ Public Class clsmmngModel
         dtFreeItem.Clear()
         Dim dcCol11 As DataColumn = New DataColumn("自由項目ID")
         Dim dcCol12 As DataColumn = New DataColumn("自由項目名称")
-        Dim dcCol13 As DataColumn = New DataColumn("ソート")
+        Dim dcCol13 As DataColumn = New DataColumn("ソート", Type.GetType("System.Int32"))
         dtFreeItem.Columns.Add(dcCol11)
         dtFreeItem.Columns.Add(dcCol12)
         dtFreeItem.Columns.Add(dcCol13)
@@ -236,10 +236,8 @@ Public Class clsmmngModel
         objListExtPtn.Add(New clsExtPtn(".mp4", "video", "opencv"))
         objListExtPtn.Add(New clsExtPtn(".3gp", "video", "opencv"))
         objListExtPtn.Add(New clsExtPtn(".wmv", "video", "opencv"))
-        ' The music entries carry an empty pattern, so GetDispMethodByExt returns "" for them, the
-        ' same as for an unknown extension.
-        objListExtPtn.Add(New clsExtPtn(".wav", "music", ""))
-        objListExtPtn.Add(New clsExtPtn(".mp3", "music", ""))
+        objListExtPtn.Add(New clsExtPtn(".wav", "music", "music"))
+        objListExtPtn.Add(New clsExtPtn(".mp3", "music", "music"))
 
 
         strErrorMessage = ""
@@ -802,6 +800,7 @@ Public Class clsmmngModel
                 drObject("THUMBNAIL_DISP_METHOD") = objObject.ThumbnailDispMethod
                 drObject("FREE_ITEM_ID") = objObject.FreeItemId
                 drObject("OBJECT_MEMO") = objObject.ObjectMemo
+                drObject("HIDDEN_FLAG") = objObject.HiddenFlag
                 drObject("EVAL") = objObject.Eval
                 drObject("GROUP_ID") = objObject.GroupId
                 ' Type 1 is picture, 2 is video and 3 is music, the same codes AddFileToGroup
@@ -922,13 +921,15 @@ Public Class clsmmngModel
         drObject("OBJECT_ID") = GetNewObjectNo()
         Dim drPicture As DataRow
         Dim drVideo As DataRow
-        ' The display pattern decides the type: "uri" is a picture (1) and "opencv" a video (2).
-        ' Anything else, including "", gives 0 and no picture or video row.
+        ' The display pattern decides the type: "uri" is a picture (1), "opencv" a video (2) and
+        ' "music" music (3). Anything else, including "", gives 0 and no type row.
         Dim strDispMethod As String = GetDispMethodByExt(New FileInfo(p_strPath).Extension)
         If strDispMethod = "uri" Then
             drObject("OBJECT_TYPE") = 1
         ElseIf strDispMethod = "opencv" Then
             drObject("OBJECT_TYPE") = 2
+        ElseIf strDispMethod = "music" Then
+            drObject("OBJECT_TYPE") = 3
         Else
             drObject("OBJECT_TYPE") = 0
         End If

@@ -64,21 +64,22 @@ Public Class AutoImportTests
     <Fact>
     Public Sub ExecAllImport_HonoursImportFileAndImportMethod()
         Dim strRoot As String = NewTempDir()
-        Directory.CreateDirectory(Path.Combine(strRoot, "sub"))
+        Directory.CreateDirectory(Path.Combine(strRoot, "sub", "deep"))
         File.WriteAllText(Path.Combine(strRoot, "sub", "a.jpg"), "")
+        File.WriteAllText(Path.Combine(strRoot, "sub", "deep", "b.jpg"), "")
         File.WriteAllText(Path.Combine(strRoot, "top.jpg"), "")
         File.WriteAllText(Path.Combine(strRoot, "top.avi"), "")
         Dim objModel = OpenModel(CopySample())
         objModel.AddAutoImport(strRoot)
-        ' 画像のみ、最上位フォルダ直下のファイル
+        ' 画像のみ、最上位フォルダとその下のすべてのフォルダのファイル
         objModel.AutoImportList(0).ImportFile = "1"
         objModel.AutoImportList(0).ImportMethod = "0"
 
         ExecAndWait(objModel)
 
         objModel.SetObjectList("0", "")
-        Assert.Equal({"top"}, objModel.ObjectList.Skip(2).Select(Function(O) O.ObjectName))
-        Assert.Equal(Path.GetFileName(strRoot), GroupNames(objModel).Last())
+        Assert.Equal({"a", "b", "top"}, objModel.ObjectList.Skip(2).Select(Function(O) O.ObjectName))
+        Assert.Equal({"sub", "deep", Path.GetFileName(strRoot)}, GroupNames(objModel).Skip(3))
     End Sub
 
 End Class

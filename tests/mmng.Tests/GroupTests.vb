@@ -58,17 +58,20 @@ Public Class GroupTests
     End Sub
 
     <Fact>
-    Public Sub CheckValue_ReportsABadDateAndALongName()
+    Public Sub CheckValue_ReportsABadDateALongNameAndALongMemo()
         Dim objGroup As New mmngLogic.clsGroup
         objGroup.GroupName = New String("あ"c, 51)
         objGroup.GroupDate = "20241399"
+        objGroup.GroupMemo = New String("メ"c, 256)
         objGroup.CheckValue()
         Assert.True(objGroup.DicErrors.ContainsKey("GroupName"))
         Assert.True(objGroup.DicErrors.ContainsKey("GroupDate"))
+        Assert.Equal("メモ２５５文字以内で入力してください。", objGroup.DicErrors("GroupMemo"))
         Assert.Equal("20241399", objGroup.GroupDate)
 
         objGroup.GroupName = New String("あ"c, 50)
         objGroup.GroupDate = "2024/12/01"
+        objGroup.GroupMemo = New String("メ"c, 255)
         objGroup.CheckValue()
         Assert.Empty(objGroup.DicErrors)
     End Sub

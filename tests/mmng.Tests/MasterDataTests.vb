@@ -79,6 +79,32 @@ Public Class MasterDataTests
     End Sub
 
     <Fact>
+    Public Sub Category1AndFreeItem_TenOrMore_AreOrderedBySortNumber()
+        Dim objModel = OpenModel(CopySample())
+        For intSort As Integer = 2 To 10
+            Dim drvNew As DataRowView = objModel.Category1DataView.AddNew
+            drvNew("カテゴリ種別") = CATEGORY1
+            drvNew("カテゴリID") = objModel.GetNewCategoryId(CATEGORY1)
+            drvNew("カテゴリ名") = "分類"
+            drvNew("ソート") = intSort + 1
+            drvNew.EndEdit()
+            objModel.UpCategory(CATEGORY1, CLng(drvNew("カテゴリID")))
+
+            drvNew = objModel.FreeItemDataView.AddNew
+            drvNew("自由項目ID") = objModel.GetNewFreeItemId()
+            drvNew("自由項目名称") = "項目"
+            drvNew("ソート") = intSort
+            drvNew.EndEdit()
+            objModel.UpFreeItem(CLng(drvNew("自由項目ID")))
+        Next
+
+        Dim objReopened = SaveAndReopen(objModel)
+        Assert.Equal("分類10", CategoryNames(objReopened)(9))
+        Assert.Equal(11, objReopened.GetCategory1Index(11))
+        Assert.Equal("項目10", FreeItemNames(objReopened).Last())
+    End Sub
+
+    <Fact>
     Public Sub Category1_DeleteFromFileThenRenameAndAdd_SurvivesSaveAndReopen()
         Dim objModel = OpenModel(CopySample())
         ' ファイルから読んだ分類を削除した後で、別の分類の変更と新規追加をする

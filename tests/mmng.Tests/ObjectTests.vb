@@ -14,22 +14,24 @@ Public Class ObjectTests
     End Sub
 
     <Fact>
-    Public Sub AddFileToGroup_PictureAndVideo_GetTheirTypeAndKindRow()
+    Public Sub AddFileToGroup_PictureVideoAndMusic_GetTheirTypeAndKindRow()
         Dim objModel = OpenModel(CopySample())
         objModel.SetSelectGroup(3)
         Dim lngPicture As Long = objModel.AddFileToGroup("/photos/sakura.JPG")
         Dim lngVideo As Long = objModel.AddFileToGroup("/videos/hanabi.mp4")
+        Dim lngMusic As Long = objModel.AddFileToGroup("/music/umi.mp3")
         Assert.Equal(3L, lngPicture)
         Assert.Equal(4L, lngVideo)
         Assert.Equal("", objModel.ErrorMessage)
 
         Dim objReopened = SaveAndReopen(objModel)
         objReopened.SetObjectList("3", "")
-        Assert.Equal({1S, 2S}, objReopened.ObjectList.Select(Function(O) O.ObjectType))
+        Assert.Equal({1S, 2S, 3S}, objReopened.ObjectList.Select(Function(O) O.ObjectType))
         Assert.Equal("sakura.JPG", objReopened.ObjectList(0).ObjectName)
         Assert.Equal(lngPicture, objReopened.PictureList.Single().ObjectId)
         Assert.Equal(lngVideo, objReopened.VideoList.Single().ObjectId)
         Assert.Equal({0}, objReopened.VideoList.Single().ThumbNailInfo)
+        Assert.Equal(lngMusic, objReopened.MusicList.Single().ObjectId)
     End Sub
 
     <Fact>
@@ -73,15 +75,19 @@ Public Class ObjectTests
     <Fact>
     Public Sub UpObjetctData_WritesTheEditedObjectsOfTheGroup()
         Dim objModel = OpenModel(CopySample())
+        objModel.SetSelectGroup(1)
+        objModel.AddFileToGroup("/music/umi.mp3")
         objModel.SetObjectList("0", "")
         objModel.ObjectList(0).ObjectMemo = "銀閣寺"
+        objModel.ObjectList(0).HiddenFlag = "1"
         objModel.ObjectList(1).ObjectMemo = "書かれない"
         objModel.PictureList(0).Count = 5
         objModel.UpObjetctData(1)
 
         Dim objReopened = SaveAndReopen(objModel)
         objReopened.SetObjectList("0", "")
-        Assert.Equal({"銀閣寺", ""}, objReopened.ObjectList.Select(Function(O) O.ObjectMemo))
+        Assert.Equal({"銀閣寺", "", ""}, objReopened.ObjectList.Select(Function(O) O.ObjectMemo))
+        Assert.Equal({"1", "0", "0"}, objReopened.ObjectList.Select(Function(O) O.HiddenFlag))
         Assert.Equal(5, objReopened.PictureList(0).Count)
     End Sub
 
