@@ -740,9 +740,6 @@ Public Class clsDataAccess
                     doc_elem.Add(item_elem)
                 End If
             Next
-            ' AcceptChanges removes the Deleted rows skipped above and marks the rest Unchanged.
-            ' This happens before the file is written.
-            dtGroup.AcceptChanges()
 
             'Objectテーブルの格納
             doc_elem = New XElement("OBJECT")
@@ -752,9 +749,7 @@ Public Class clsDataAccess
                     Dim item_elem As XElement = New XElement("ITEM")
                     item_elem.Add(New XAttribute("OBJECT_ID", dtObject.Rows(i)("OBJECT_ID")))
                     Dim OBJECT_TYPE As XElement = New XElement("OBJECT_TYPE")
-                    ' RepNullInt returns Short, so every value saved through it must fit in -32768
-                    ' to 32767. For example, 40000 throws, which stops the save in the catch
-                    ' below.
+                    ' RepNullInt returns Integer, so every value saved through it must fit in Int32.
                     OBJECT_TYPE.Add(RepNullInt(dtObject.Rows(i)("OBJECT_TYPE"), 0))
                     item_elem.Add(OBJECT_TYPE)
                     Dim OBJECT_NAME As XElement = New XElement("OBJECT_NAME")
@@ -791,7 +786,6 @@ Public Class clsDataAccess
                     doc_elem.Add(item_elem)
                 End If
             Next
-            dtObject.AcceptChanges()
 
             'Pictureテーブルの格納
             doc_elem = New XElement("PICTURE")
@@ -806,7 +800,6 @@ Public Class clsDataAccess
                     doc_elem.Add(item_elem)
                 End If
             Next
-            dtPicture.AcceptChanges()
 
             'Videoテーブルの格納
             doc_elem = New XElement("VIDEO")
@@ -821,7 +814,6 @@ Public Class clsDataAccess
                     doc_elem.Add(item_elem)
                 End If
             Next
-            dtVideo.AcceptChanges()
 
             'Musicテーブルの格納
             doc_elem = New XElement("MUSIC")
@@ -831,44 +823,44 @@ Public Class clsDataAccess
                     Dim item_elem As XElement = New XElement("ITEM")
                     item_elem.Add(New XAttribute("OBJECT_ID", dtMusic.Rows(i)("OBJECT_ID")))
                     Dim PRE_PLAY_POS As XElement = New XElement("PRE_PLAY_POS")
-                    ' PRE_PLAY_POS is a String column but is saved as Short, so a stored position
-                    ' above 32767 makes the save fail.
+                    ' PRE_PLAY_POS is a String column but is saved as Integer.
                     PRE_PLAY_POS.Add(RepNullInt(dtMusic.Rows(i)("PRE_PLAY_POS"), 0))
                     item_elem.Add(PRE_PLAY_POS)
                     doc_elem.Add(item_elem)
                 End If
             Next
-            dtMusic.AcceptChanges()
 
             'Playlistテーブルの格納
             doc_elem = New XElement("PLAY_LIST")
             doc_root.Add(doc_elem)
             For i As Integer = 0 To dtPlayList.Rows.Count - 1
-                Dim item_elem As XElement = New XElement("ITEM")
-                item_elem.Add(New XAttribute("PLAY_LIST_ID", dtPlayList.Rows(i)("PLAY_LIST_ID")))
-                item_elem.Add(New XAttribute("OBJECT_ID", dtPlayList.Rows(i)("OBJECT_ID")))
-                Dim SORT_NO As XElement = New XElement("SORT_NO")
-                SORT_NO.Add(RepNullInt(dtPlayList.Rows(i)("SORT_NO"), 0))
-                item_elem.Add(SORT_NO)
-                doc_elem.Add(item_elem)
+                If dtPlayList.Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim item_elem As XElement = New XElement("ITEM")
+                    item_elem.Add(New XAttribute("PLAY_LIST_ID", dtPlayList.Rows(i)("PLAY_LIST_ID")))
+                    item_elem.Add(New XAttribute("OBJECT_ID", dtPlayList.Rows(i)("OBJECT_ID")))
+                    Dim SORT_NO As XElement = New XElement("SORT_NO")
+                    SORT_NO.Add(RepNullInt(dtPlayList.Rows(i)("SORT_NO"), 0))
+                    item_elem.Add(SORT_NO)
+                    doc_elem.Add(item_elem)
+                End If
             Next
-            dtPlayList.AcceptChanges()
 
             'AutoImportテーブルの格納
             doc_elem = New XElement("AUTO_IMPORT")
             doc_root.Add(doc_elem)
             For i As Integer = 0 To dtAutoImport.Rows.Count - 1
-                Dim item_elem As XElement = New XElement("ITEM")
-                item_elem.Add(New XAttribute("IMPORT_PATH", dtAutoImport.Rows(i)("IMPORT_PATH")))
-                Dim IMPORT_FILE As XElement = New XElement("IMPORT_FILE")
-                IMPORT_FILE.Add(RepNullInt(dtAutoImport.Rows(i)("IMPORT_FILE"), 0))
-                item_elem.Add(IMPORT_FILE)
-                Dim IMPORT_METHOD As XElement = New XElement("IMPORT_METHOD")
-                IMPORT_METHOD.Add(RepNullInt(dtAutoImport.Rows(i)("IMPORT_METHOD"), 0))
-                item_elem.Add(IMPORT_METHOD)
-                doc_elem.Add(item_elem)
+                If dtAutoImport.Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim item_elem As XElement = New XElement("ITEM")
+                    item_elem.Add(New XAttribute("IMPORT_PATH", dtAutoImport.Rows(i)("IMPORT_PATH")))
+                    Dim IMPORT_FILE As XElement = New XElement("IMPORT_FILE")
+                    IMPORT_FILE.Add(RepNullInt(dtAutoImport.Rows(i)("IMPORT_FILE"), 0))
+                    item_elem.Add(IMPORT_FILE)
+                    Dim IMPORT_METHOD As XElement = New XElement("IMPORT_METHOD")
+                    IMPORT_METHOD.Add(RepNullInt(dtAutoImport.Rows(i)("IMPORT_METHOD"), 0))
+                    item_elem.Add(IMPORT_METHOD)
+                    doc_elem.Add(item_elem)
+                End If
             Next
-            dtAutoImport.AcceptChanges()
 
             'Categoryテーブルの格納
             doc_elem = New XElement("CATEGORY")
@@ -890,7 +882,6 @@ Public Class clsDataAccess
                     doc_elem.Add(item_elem)
                 End If
             Next
-            dtCategory.AcceptChanges()
 
             'FreeItemテーブルの格納
             doc_elem = New XElement("FREE_ITEM")
@@ -908,59 +899,61 @@ Public Class clsDataAccess
                     doc_elem.Add(item_elem)
                 End If
             Next
-            dtFreeItem.AcceptChanges()
 
             'Ownerテーブルの格納
             doc_elem = New XElement("OWNER")
             doc_root.Add(doc_elem)
             For i As Integer = 0 To dtOwner.Rows.Count - 1
-                Dim item_elem As XElement = New XElement("ITEM")
-                item_elem.Add(New XAttribute("OWNER_ID", dtOwner.Rows(i)("OWNER_ID")))
+                If dtOwner.Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim item_elem As XElement = New XElement("ITEM")
+                    item_elem.Add(New XAttribute("OWNER_ID", dtOwner.Rows(i)("OWNER_ID")))
 
-                Dim OWNER_NAME As XElement = New XElement("OWNER_NAME")
-                OWNER_NAME.Add(RepNullStr(dtOwner.Rows(i)("OWNER_NAME"), ""))
-                item_elem.Add(OWNER_NAME)
+                    Dim OWNER_NAME As XElement = New XElement("OWNER_NAME")
+                    OWNER_NAME.Add(RepNullStr(dtOwner.Rows(i)("OWNER_NAME"), ""))
+                    item_elem.Add(OWNER_NAME)
 
-                Dim SORT_NO As XElement = New XElement("SORT_NO")
-                SORT_NO.Add(RepNullInt(dtOwner.Rows(i)("SORT_NO"), 0))
-                item_elem.Add(SORT_NO)
+                    Dim SORT_NO As XElement = New XElement("SORT_NO")
+                    SORT_NO.Add(RepNullInt(dtOwner.Rows(i)("SORT_NO"), 0))
+                    item_elem.Add(SORT_NO)
 
-                doc_elem.Add(item_elem)
+                    doc_elem.Add(item_elem)
+                End If
             Next
-            dtOwner.AcceptChanges()
 
             'PlayListMastテーブルの格納
             doc_elem = New XElement("PLAY_LIST_MASTER")
             doc_root.Add(doc_elem)
             For i As Integer = 0 To dtPlayListMst.Rows.Count - 1
-                Dim item_elem As XElement = New XElement("ITEM")
-                item_elem.Add(New XAttribute("PLAY_LIST_ID", dtPlayListMst.Rows(i)("PLAY_LIST_ID")))
+                If dtPlayListMst.Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim item_elem As XElement = New XElement("ITEM")
+                    item_elem.Add(New XAttribute("PLAY_LIST_ID", dtPlayListMst.Rows(i)("PLAY_LIST_ID")))
 
-                Dim PLAY_LIST_NAME As XElement = New XElement("PLAY_LIST_NAME")
-                PLAY_LIST_NAME.Add(RepNullStr(dtPlayListMst.Rows(i)("PLAY_LIST_NAME"), ""))
-                item_elem.Add(PLAY_LIST_NAME)
+                    Dim PLAY_LIST_NAME As XElement = New XElement("PLAY_LIST_NAME")
+                    PLAY_LIST_NAME.Add(RepNullStr(dtPlayListMst.Rows(i)("PLAY_LIST_NAME"), ""))
+                    item_elem.Add(PLAY_LIST_NAME)
 
-                Dim SORT_NO As XElement = New XElement("SORT_NO")
-                SORT_NO.Add(RepNullInt(dtPlayListMst.Rows(i)("SORT_NO"), 0))
-                item_elem.Add(SORT_NO)
+                    Dim SORT_NO As XElement = New XElement("SORT_NO")
+                    SORT_NO.Add(RepNullInt(dtPlayListMst.Rows(i)("SORT_NO"), 0))
+                    item_elem.Add(SORT_NO)
 
-                doc_elem.Add(item_elem)
+                    doc_elem.Add(item_elem)
+                End If
             Next
-            dtPlayListMst.AcceptChanges()
 
             'Settingsテーブルの格納
             doc_elem = New XElement("SETTINGS")
             doc_root.Add(doc_elem)
             For i As Integer = 0 To dtSettings.Rows.Count - 1
-                Dim item_elem As XElement = New XElement("ITEM")
-                item_elem.Add(New XAttribute("SET_KEY", dtSettings.Rows(i)("SET_KEY")))
-                Dim SET_VALUE As XElement = New XElement("SET_VALUE")
-                SET_VALUE.Add(RepNullStr(dtSettings.Rows(i)("SET_VALUE"), ""))
-                item_elem.Add(SET_VALUE)
+                If dtSettings.Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim item_elem As XElement = New XElement("ITEM")
+                    item_elem.Add(New XAttribute("SET_KEY", dtSettings.Rows(i)("SET_KEY")))
+                    Dim SET_VALUE As XElement = New XElement("SET_VALUE")
+                    SET_VALUE.Add(RepNullStr(dtSettings.Rows(i)("SET_VALUE"), ""))
+                    item_elem.Add(SET_VALUE)
 
-                doc_elem.Add(item_elem)
+                    doc_elem.Add(item_elem)
+                End If
             Next
-            dtSettings.AcceptChanges()
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "XML作成中エラー")
@@ -971,14 +964,30 @@ Public Class clsDataAccess
             ' This overwrites any existing file and writes UTF-8, which matches the declared
             ' encoding.
             sw = New System.IO.StreamWriter(strXmlPath)
-            ' The declaration is written separately because XDocument.ToString leaves it out.
-            sw.Write(doc.Declaration)
-            sw.Write(doc.ToString())
-            sw.Close()
+            ' 書き込みでエラーが発生してもファイルを閉じる
+            Using sw
+                ' The declaration is written separately because XDocument.ToString leaves it out.
+                sw.Write(doc.Declaration)
+                sw.Write(doc.ToString())
+            End Using
         Catch ex2 As Exception
             MsgBox(ex2.Message, MsgBoxStyle.Information, "XMLファイル作成中エラー")
             Return -1
         End Try
+
+        ' ファイルに書き込めた後で変更を確定する（削除行を除き、残りを未変更にする）
+        dtGroup.AcceptChanges()
+        dtObject.AcceptChanges()
+        dtPicture.AcceptChanges()
+        dtVideo.AcceptChanges()
+        dtMusic.AcceptChanges()
+        dtPlayList.AcceptChanges()
+        dtAutoImport.AcceptChanges()
+        dtCategory.AcceptChanges()
+        dtFreeItem.AcceptChanges()
+        dtOwner.AcceptChanges()
+        dtPlayListMst.AcceptChanges()
+        dtSettings.AcceptChanges()
         Return 0
     End Function
     ''' <summary>
@@ -1013,20 +1022,19 @@ Public Class clsDataAccess
     ''' <param name="p_Value">対象文字列</param>
     ''' <param name="p_RepStr">繕う文字列</param>
     ''' <returns>繕われた文字列</returns>
-    Private Function RepNullInt(ByVal p_Value As Object, ByVal p_RepStr As Short) As Short
+    Private Function RepNullInt(ByVal p_Value As Object, ByVal p_RepStr As Integer) As Integer
         ' Returns the replacement for Nothing or DBNull, and otherwise converts the value to
-        ' Short. Examples: ("12", 0) gives 12; (DBNull, 0) gives 0; 40000 throws
-        ' OverflowException.
+        ' Integer. Examples: ("12", 0) gives 12; (DBNull, 0) gives 0; 40000 gives 40000.
         If p_Value Is Nothing Then
             Return p_RepStr
         End If
         If IsDBNull(p_Value) Then
             Return p_RepStr
         End If
-        ' Numbers and numeric strings end here. Values outside the Short range throw instead of
+        ' Numbers and numeric strings end here. Values outside the Integer range throw instead of
         ' being clipped.
         If IsNumeric(p_Value) Then
-            Return CType(p_Value, Short)
+            Return CType(p_Value, Integer)
         End If
 
         ' Only non-numeric values reach this point. An empty string gives the replacement, and any
@@ -1034,7 +1042,7 @@ Public Class clsDataAccess
         If p_Value = "" Then
             Return p_RepStr
         End If
-        Return CType(p_Value, Short)
+        Return CType(p_Value, Integer)
     End Function
     ''' <summary>
     ''' Returns a Date with no time part, or the default Date value for Nothing, DBNull or text that

@@ -95,11 +95,26 @@ Public Class DataFileTests
     End Sub
 
     <Fact>
-    Public Sub SaveXml_ToAMissingFolder_Returns0AfterTheMessage()
+    Public Sub SaveXml_ToAMissingFolder_Returns0AfterTheMessageAndKeepsTheChanges()
         Dim objModel = OpenModel(CopySample())
+        objModel.DelGroup(3)
         Dim intCount As Integer = MsgBoxCount("XMLファイル作成中エラー")
         Assert.Equal(0, CInt(objModel.SaveXml(Path.Combine(NewTempDir(), "none", "copy.xml"))))
         WaitForMsgBox("XMLファイル作成中エラー", intCount + 1)
+        Assert.True(objModel.ModCheckData())
+    End Sub
+
+    <Fact>
+    Public Sub Preserve_AfterDeletingASettingsRow_WritesTheOtherRows()
+        Dim strPath As String = CopySample()
+        Dim objData As New mmngDataAccess.clsDataAccess
+        Assert.True(objData.ReadData(strPath))
+        objData.SettingsDataTable.Rows(0).Delete()
+        Assert.Equal(1, CInt(objData.Preserve()))
+
+        Dim objReopened As New mmngDataAccess.clsDataAccess
+        Assert.True(objReopened.ReadData(strPath))
+        Assert.Equal({"DISP_SIZE"}, objReopened.SettingsDataTable.AsEnumerable.Select(Function(R) CStr(R("SET_KEY"))))
     End Sub
 
 End Class

@@ -82,6 +82,8 @@ Public Class ObjectTests
         objModel.ObjectList(0).HiddenFlag = "1"
         objModel.ObjectList(1).ObjectMemo = "書かれない"
         objModel.PictureList(0).Count = 5
+        ' Short に収まらない再生位置
+        objModel.MusicList(0).PrePlsyPos = 40000
         objModel.UpObjetctData(1)
 
         Dim objReopened = SaveAndReopen(objModel)
@@ -89,6 +91,7 @@ Public Class ObjectTests
         Assert.Equal({"銀閣寺", "", ""}, objReopened.ObjectList.Select(Function(O) O.ObjectMemo))
         Assert.Equal({"1", "0", "0"}, objReopened.ObjectList.Select(Function(O) O.HiddenFlag))
         Assert.Equal(5, objReopened.PictureList(0).Count)
+        Assert.Equal(40000, objReopened.MusicList(0).PrePlsyPos)
     End Sub
 
     <Fact>
