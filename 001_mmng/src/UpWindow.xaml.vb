@@ -167,9 +167,11 @@ Partial Public Class UpWindow
     End Sub
 
     ''' <summary>
-    ''' Stop and close so the media is not left open after the window closes.
+    ''' Stop and close so the media is not left open after the window closes, and stop the
+    ''' progress timer that MediaOpened started.
     ''' </summary>
     Private Sub UpWindow_Close()
+        Me.dispatchertimerVideoPrg.Stop()
         Me.meVideo.Stop()
         Me.meVideo.Close()
     End Sub

@@ -739,6 +739,7 @@ Public Class clsVMDataMenteWindows
             End Get
             Set(ByVal value As Integer)
                 intSortNo = value
+                OnPropertyChanged("SortNo")
             End Set
         End Property
 

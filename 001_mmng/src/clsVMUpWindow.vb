@@ -221,41 +221,42 @@ Public Class clsVMUpWindow
                 Dim intCaptureFrame As Integer
 
 
-                Dim capture As New OpenCvSharp.CvCapture(objFileNodeList.Item(CInt(intCurrentDispIndex)).FullPath)
+                Using capture As New OpenCvSharp.CvCapture(objFileNodeList.Item(CInt(intCurrentDispIndex)).FullPath)
 
-                ' If the frame count is below 1 or unknown, intCaptureFrame stays 0 and the first
-                ' frame is read. For 301 frames, 301 / 2 = 150.5, and CInt rounds half to even,
-                ' giving 150.
-                If capture.GetCaptureProperty(OpenCvSharp.CaptureProperty.FrameCount) >= 1 Then
-                    intCaptureFrame = CInt(capture.GetCaptureProperty(OpenCvSharp.CaptureProperty.FrameCount) / 2)
-                End If
-                capture.SetCaptureProperty(OpenCvSharp.CaptureProperty.PosFrames, intCaptureFrame)
-                ' If no frame comes back, FileImg keeps showing the previous file's image.
-                Dim image As OpenCvSharp.IplImage = capture.QueryFrame()
-                If image IsNot Nothing Then
-                    ' OnLoad decodes the whole bitmap at once, so the stream can be disposed when
-                    ' the Using block ends.
-                    Using bmpStream As New System.IO.MemoryStream()
-                        image.ToBitmap.Save(bmpStream, System.Drawing.Imaging.ImageFormat.Bmp)
-                        ' Save leaves the position at the end, so rewind before decoding.
-                        bmpStream.Seek(0, System.IO.SeekOrigin.Begin)
-                        imgFileImg.Source = System.Windows.Media.Imaging.BitmapFrame.Create(bmpStream, System.Windows.Media.Imaging.BitmapCreateOptions.None, System.Windows.Media.Imaging.BitmapCacheOption.OnLoad)
-                        OnPropertyChanged("FileImg")
-                        '表示中のViewに対し、今画像からBitmapImageを作成し、Templeteに渡す
-                        Dim encoder As New System.Windows.Media.Imaging.JpegBitmapEncoder()
-                        Dim strm As New System.IO.MemoryStream()
+                    ' If the frame count is below 1 or unknown, intCaptureFrame stays 0 and the first
+                    ' frame is read. For 301 frames, 301 / 2 = 150.5, and CInt rounds half to even,
+                    ' giving 150.
+                    If capture.GetCaptureProperty(OpenCvSharp.CaptureProperty.FrameCount) >= 1 Then
+                        intCaptureFrame = CInt(capture.GetCaptureProperty(OpenCvSharp.CaptureProperty.FrameCount) / 2)
+                    End If
+                    capture.SetCaptureProperty(OpenCvSharp.CaptureProperty.PosFrames, intCaptureFrame)
+                    ' If no frame comes back, FileImg keeps showing the previous file's image.
+                    Dim image As OpenCvSharp.IplImage = capture.QueryFrame()
+                    If image IsNot Nothing Then
+                        ' OnLoad decodes the whole bitmap at once, so the stream can be disposed when
+                        ' the Using block ends.
+                        Using bmpStream As New System.IO.MemoryStream(), bmpFrame As System.Drawing.Bitmap = image.ToBitmap
+                            bmpFrame.Save(bmpStream, System.Drawing.Imaging.ImageFormat.Bmp)
+                            ' Save leaves the position at the end, so rewind before decoding.
+                            bmpStream.Seek(0, System.IO.SeekOrigin.Begin)
+                            imgFileImg.Source = System.Windows.Media.Imaging.BitmapFrame.Create(bmpStream, System.Windows.Media.Imaging.BitmapCreateOptions.None, System.Windows.Media.Imaging.BitmapCacheOption.OnLoad)
+                            OnPropertyChanged("FileImg")
+                            '表示中のViewに対し、今画像からBitmapImageを作成し、Templeteに渡す
+                            Dim encoder As New System.Windows.Media.Imaging.JpegBitmapEncoder()
+                            Dim strm As New System.IO.MemoryStream()
 
-                        ' The frame is re-encoded to JPEG and stored in bmimgDisp as a copy of the
-                        ' bytes, so it does not depend on bmpStream after disposal.
-                        encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(imgFileImg.Source.Clone, System.Windows.Media.Imaging.BitmapSource)))
-                        encoder.Save(strm)
-                        bmimgDisp.BeginInit()
-                        bmimgDisp.StreamSource = New System.IO.MemoryStream(strm.ToArray())
-                        bmimgDisp.EndInit()
-                    End Using
+                            ' The frame is re-encoded to JPEG and stored in bmimgDisp as a copy of the
+                            ' bytes, so it does not depend on bmpStream after disposal.
+                            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(imgFileImg.Source.Clone, System.Windows.Media.Imaging.BitmapSource)))
+                            encoder.Save(strm)
+                            bmimgDisp.BeginInit()
+                            bmimgDisp.StreamSource = New System.IO.MemoryStream(strm.ToArray())
+                            bmimgDisp.EndInit()
+                        End Using
 
-                End If
-                OnPropertyChanged("FileUri")
+                    End If
+                    OnPropertyChanged("FileUri")
+                End Using
 
             Catch ex As Exception
                 ' Any failure in the video path only shows a message. The previous image stays,
@@ -272,6 +273,8 @@ Public Class clsVMUpWindow
                 System.Windows.Int32Rect.Empty,
                 System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions()
               )
+            ' BitmapSource は画像を複写して持つので、アイコンはここで解放する
+            icn.Dispose()
 
 
             imgFileImg.Source = bmSource

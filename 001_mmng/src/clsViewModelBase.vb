@@ -96,9 +96,16 @@ Public Class clsViewModelBase
     End Sub
 
     Protected Sub ClearError()
+        ' エラーのあった項目を控えてから消し、項目毎に通知してメッセージを作り直す
+        Dim lstPropertyNames As New List(Of String)(errors.Keys)
 
         errors.Clear()
 
+        For Each strPropertyName As String In lstPropertyNames
+            OnErrorsChanged(strPropertyName)
+        Next
+        MakeMessage()
+        OnPropertyChanged("Message")
     End Sub
 
     Private strMessage As String

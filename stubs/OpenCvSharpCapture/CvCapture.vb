@@ -5,6 +5,7 @@
 ''' 動画ファイルのキャプチャ（OpenCvSharp4 の VideoCapture に委譲）
 ''' </summary>
 Public Class CvCapture
+    Implements IDisposable
 
     Private objVideoCapture As VideoCapture
 
@@ -31,6 +32,13 @@ Public Class CvCapture
         End If
         Return New IplImage(matFrame)
     End Function
+
+    ''' <summary>
+    ''' 動画ファイルとデコーダを解放する
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        objVideoCapture.Dispose()
+    End Sub
 
     Private Function ToVideoCaptureProperty(ByVal p_Property As CaptureProperty) As VideoCaptureProperties
         Select Case p_Property
