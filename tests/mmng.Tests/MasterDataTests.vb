@@ -15,18 +15,39 @@ Public Class MasterDataTests
         Return p_objModel.FreeItemDataView.Cast(Of DataRowView).Select(Function(R) CStr(R("自由項目名称")) & CStr(R("ソート"))).ToArray()
     End Function
 
+    ''' <summary>
+    ''' 分類1を画面と同じ手順で追加し、払い出されたIDを返す
+    ''' </summary>
+    Private Function AddCategory1(ByVal p_objModel As mmngLogic.clsmmngModel, ByVal p_strName As String, ByVal p_intSort As Integer) As Long
+        Dim drvNew As DataRowView = p_objModel.Category1DataView.AddNew
+        drvNew("カテゴリ種別") = CATEGORY1
+        drvNew("カテゴリID") = p_objModel.GetNewCategoryId(CATEGORY1)
+        drvNew("カテゴリ名") = p_strName
+        drvNew("ソート") = p_intSort
+        drvNew.EndEdit()
+        p_objModel.UpCategory(CATEGORY1, CLng(drvNew("カテゴリID")))
+        Return CLng(drvNew("カテゴリID"))
+    End Function
+
+    ''' <summary>
+    ''' 自由項目を画面と同じ手順で追加し、払い出されたIDを返す
+    ''' </summary>
+    Private Function AddFreeItem(ByVal p_objModel As mmngLogic.clsmmngModel, ByVal p_strName As String, ByVal p_intSort As Integer) As Long
+        Dim drvNew As DataRowView = p_objModel.FreeItemDataView.AddNew
+        drvNew("自由項目ID") = p_objModel.GetNewFreeItemId()
+        drvNew("自由項目名称") = p_strName
+        drvNew("ソート") = p_intSort
+        drvNew.EndEdit()
+        p_objModel.UpFreeItem(CLng(drvNew("自由項目ID")))
+        Return CLng(drvNew("自由項目ID"))
+    End Function
+
     <Fact>
     Public Sub Category1_AddRenameMoveDelete_SurvivesSaveAndReopen()
         Dim objModel = OpenModel(CopySample())
 
         ' 追加
-        Dim drvNew As DataRowView = objModel.Category1DataView.AddNew
-        drvNew("カテゴリ種別") = CATEGORY1
-        drvNew("カテゴリID") = objModel.GetNewCategoryId(CATEGORY1)
-        drvNew("カテゴリ名") = "記念日"
-        drvNew("ソート") = 3
-        drvNew.EndEdit()
-        objModel.UpCategory(CATEGORY1, 3)
+        Assert.Equal(3L, AddCategory1(objModel, "記念日", 3))
 
         ' 名称変更
         objModel.Category1DataView.RowFilter = "カテゴリ種別='" & CATEGORY1 & "' AND カテゴリID=1"
@@ -53,12 +74,7 @@ Public Class MasterDataTests
     Public Sub FreeItem_AddRenameMoveDelete_SurvivesSaveAndReopen()
         Dim objModel = OpenModel(CopySample())
 
-        Dim drvNew As DataRowView = objModel.FreeItemDataView.AddNew
-        drvNew("自由項目ID") = objModel.GetNewFreeItemId()
-        drvNew("自由項目名称") = "あとで見る"
-        drvNew("ソート") = 2
-        drvNew.EndEdit()
-        objModel.UpFreeItem(2)
+        Assert.Equal(2L, AddFreeItem(objModel, "あとで見る", 2))
 
         objModel.FreeItemDataView.RowFilter = "自由項目ID=1"
         objModel.FreeItemDataView(0)("自由項目名称") = "大好き"
@@ -82,20 +98,8 @@ Public Class MasterDataTests
     Public Sub Category1AndFreeItem_TenOrMore_AreOrderedBySortNumber()
         Dim objModel = OpenModel(CopySample())
         For intSort As Integer = 2 To 10
-            Dim drvNew As DataRowView = objModel.Category1DataView.AddNew
-            drvNew("カテゴリ種別") = CATEGORY1
-            drvNew("カテゴリID") = objModel.GetNewCategoryId(CATEGORY1)
-            drvNew("カテゴリ名") = "分類"
-            drvNew("ソート") = intSort + 1
-            drvNew.EndEdit()
-            objModel.UpCategory(CATEGORY1, CLng(drvNew("カテゴリID")))
-
-            drvNew = objModel.FreeItemDataView.AddNew
-            drvNew("自由項目ID") = objModel.GetNewFreeItemId()
-            drvNew("自由項目名称") = "項目"
-            drvNew("ソート") = intSort
-            drvNew.EndEdit()
-            objModel.UpFreeItem(CLng(drvNew("自由項目ID")))
+            AddCategory1(objModel, "分類", intSort + 1)
+            AddFreeItem(objModel, "項目", intSort)
         Next
 
         Dim objReopened = SaveAndReopen(objModel)
@@ -115,13 +119,7 @@ Public Class MasterDataTests
         objModel.Category1DataView.RowFilter = ""
         objModel.UpCategory(CATEGORY1, 2)
 
-        Dim drvNew As DataRowView = objModel.Category1DataView.AddNew
-        drvNew("カテゴリ種別") = CATEGORY1
-        drvNew("カテゴリID") = objModel.GetNewCategoryId(CATEGORY1)
-        drvNew("カテゴリ名") = "記念日"
-        drvNew("ソート") = 2
-        drvNew.EndEdit()
-        objModel.UpCategory(CATEGORY1, CLng(drvNew("カテゴリID")))
+        AddCategory1(objModel, "記念日", 2)
 
         Dim objReopened = SaveAndReopen(objModel)
         Assert.Equal({"学校行事1", "記念日2"}, CategoryNames(objReopened))
@@ -133,15 +131,10 @@ Public Class MasterDataTests
         objModel.DelFreeItem(1)
 
         ' 削除したIDは再び払い出される
-        Dim drvNew As DataRowView = objModel.FreeItemDataView.AddNew
-        drvNew("自由項目ID") = objModel.GetNewFreeItemId()
-        drvNew("自由項目名称") = "あとで見る"
-        drvNew("ソート") = 1
-        drvNew.EndEdit()
-        objModel.UpFreeItem(CLng(drvNew("自由項目ID")))
+        Dim lngFreeItemId As Long = AddFreeItem(objModel, "あとで見る", 1)
 
         objModel.FreeItemDataView(0)("自由項目名称") = "大好き"
-        objModel.UpFreeItem(CLng(drvNew("自由項目ID")))
+        objModel.UpFreeItem(lngFreeItemId)
 
         Dim objReopened = SaveAndReopen(objModel)
         Assert.Equal({"大好き1"}, FreeItemNames(objReopened))
