@@ -93,8 +93,8 @@ Partial Public Class UpWindow
         End If
 
         '// スライダー初期化
-        Me.sldVideoPrg.Maximum = meVideoTimespan.TotalSeconds  '// MeliaElement ビデオ長さ(秒)をスライダーの最大値にセット
-        Me.objVMUpWindow.MeliaElementTotalSecound = meVideoTimespan.TotalSeconds
+        Me.sldVideoPrg.Maximum = meVideoTimespan.TotalSeconds  '// MediaElement ビデオ長さ(秒)をスライダーの最大値にセット
+        Me.objVMUpWindow.MediaElementTotalSecond = meVideoTimespan.TotalSeconds
         Me.objVMUpWindow.SetTotalPlayTime()
 
         ' Slider units are seconds, so one small step moves the video one second.
@@ -128,9 +128,9 @@ Partial Public Class UpWindow
 
         '// スライダードラッグ中出ない時
         Me.blnSldVideoPrgValChangeEnable = False
-        Me.objVMUpWindow.MeliaElementNowSecound = Me.meVideo.Position.TotalSeconds
+        Me.objVMUpWindow.MediaElementNowSecond = Me.meVideo.Position.TotalSeconds
 
-        Me.objVMUpWindow.MeliaElementPlayPosition = Me.meVideo.Position
+        Me.objVMUpWindow.MediaElementPlayPosition = Me.meVideo.Position
         Me.objVMUpWindow.Play_Tick()
 
         '// スライダーの値を変更(Valuechange発生) byLib

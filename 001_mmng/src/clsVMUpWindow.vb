@@ -23,9 +23,9 @@ Public Class clsVMUpWindow
     Dim blnEnableNextButton As Boolean
     Dim blnEnablePreButton As Boolean
 
-    Dim tsMeliaElementPlayPosition As TimeSpan
-    Dim dblMeliaElementTotalSecound As Double
-    Dim dblMeliaElementNowSecound As Double
+    Dim tsMediaElementPlayPosition As TimeSpan
+    Dim dblMediaElementTotalSecond As Double
+    Dim dblMediaElementNowSecond As Double
     Dim strDispPlayPosTime As String
     Dim strDispTotalPlayTime As String
 
@@ -102,36 +102,36 @@ Public Class clsVMUpWindow
         End Get
     End Property
 
-    Public Property MeliaElementPlayPosition() As TimeSpan
+    Public Property MediaElementPlayPosition() As TimeSpan
         Set(value As TimeSpan)
-            tsMeliaElementPlayPosition = value
+            tsMediaElementPlayPosition = value
         End Set
         Get
-            Return tsMeliaElementPlayPosition
+            Return tsMediaElementPlayPosition
         End Get
     End Property
-    Public Property MeliaElementNowSecound() As Double
+    Public Property MediaElementNowSecond() As Double
         Set(value As Double)
-            dblMeliaElementNowSecound = value
+            dblMediaElementNowSecond = value
             ' Only this setter notifies the view. The other fields are written by methods that
             ' raise OnPropertyChanged themselves.
-            OnPropertyChanged("MeliaElementNowSecound")
+            OnPropertyChanged("MediaElementNowSecond")
         End Set
         Get
-            Return dblMeliaElementNowSecound
+            Return dblMediaElementNowSecond
         End Get
     End Property
-    Public Property MeliaElementTotalSecound() As Double
+    Public Property MediaElementTotalSecond() As Double
         Set(value As Double)
 
             ' The text does not refresh here. Call SetTotalPlayTime afterwards to update
             ' DispTotalPlayTime.
-            dblMeliaElementTotalSecound = value
+            dblMediaElementTotalSecond = value
 
         End Set
         Get
 
-            Return dblMeliaElementTotalSecound
+            Return dblMediaElementTotalSecond
 
         End Get
     End Property
@@ -365,9 +365,9 @@ Public Class clsVMUpWindow
         ' Floor before CShort stops rounding up, so 59.7 s stays 59 rather than becoming 60. For
         ' example, 3725.4 s gives 1 h, 2 min and 5 s, shown as "1:02:05". Hours are not padded and
         ' count past 24.
-        Dim intCalcHour As Short = CShort(Math.Floor(dblMeliaElementTotalSecound / 3600))
-        Dim intCalcMin As Short = CShort(Math.Floor((dblMeliaElementTotalSecound - (intCalcHour * 3600)) / 60))
-        Dim intCalcSec As Short = CShort(Math.Floor(dblMeliaElementTotalSecound - (intCalcHour * 3600) - (intCalcMin * 60)))
+        Dim intCalcHour As Short = CShort(Math.Floor(dblMediaElementTotalSecond / 3600))
+        Dim intCalcMin As Short = CShort(Math.Floor((dblMediaElementTotalSecond - (intCalcHour * 3600)) / 60))
+        Dim intCalcSec As Short = CShort(Math.Floor(dblMediaElementTotalSecond - (intCalcHour * 3600) - (intCalcMin * 60)))
         strDispTotalPlayTime = intCalcHour & ":" & Right("0" & intCalcMin.ToString, 2) & ":" & Right("0" & intCalcSec.ToString, 2)
 
         OnPropertyChanged("DispTotalPlayTime")
@@ -379,7 +379,7 @@ Public Class clsVMUpWindow
     Public Sub Play_Tick()
         ' "h" is the hours part of the TimeSpan only, so days are dropped. A 25-hour position
         ' shows "1:00:00", unlike SetTotalPlayTime.
-        strDispPlayPosTime = tsMeliaElementPlayPosition.ToString("h\:mm\:ss")
+        strDispPlayPosTime = tsMediaElementPlayPosition.ToString("h\:mm\:ss")
 
         OnPropertyChanged("DispPlayPosTime")
 

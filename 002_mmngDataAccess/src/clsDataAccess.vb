@@ -1020,16 +1020,16 @@ Public Class clsDataAccess
     ''' 変換データがなしの場合繕う（数値型）
     ''' </summary>
     ''' <param name="p_Value">対象文字列</param>
-    ''' <param name="p_RepStr">繕う文字列</param>
+    ''' <param name="p_RepInt">繕う数値</param>
     ''' <returns>繕われた文字列</returns>
-    Private Function RepNullInt(ByVal p_Value As Object, ByVal p_RepStr As Integer) As Integer
+    Private Function RepNullInt(ByVal p_Value As Object, ByVal p_RepInt As Integer) As Integer
         ' Returns the replacement for Nothing or DBNull, and otherwise converts the value to
         ' Integer. Examples: ("12", 0) gives 12; (DBNull, 0) gives 0; 40000 gives 40000.
         If p_Value Is Nothing Then
-            Return p_RepStr
+            Return p_RepInt
         End If
         If IsDBNull(p_Value) Then
-            Return p_RepStr
+            Return p_RepInt
         End If
         ' Numbers and numeric strings end here. Values outside the Integer range throw instead of
         ' being clipped.
@@ -1040,7 +1040,7 @@ Public Class clsDataAccess
         ' Only non-numeric values reach this point. An empty string gives the replacement, and any
         ' other text throws in the conversion below.
         If p_Value = "" Then
-            Return p_RepStr
+            Return p_RepInt
         End If
         Return CType(p_Value, Integer)
     End Function

@@ -21,7 +21,7 @@ Public Class clsGroup
     Private strParentGroupId As String                  '所属グループID
     Private strUpdateDateTime As String                 '更新日時
 
-    Private strDicErrors As Dictionary(Of String, String)   'エラー内容Dic
+    Private objDicErrors As Dictionary(Of String, String)   'エラー内容Dic
 
 
     '****************************************
@@ -111,10 +111,10 @@ Public Class clsGroup
     End Property
     Public Property DicErrors As Dictionary(Of String, String)
         Get
-            Return strDicErrors
+            Return objDicErrors
         End Get
         Set(ByVal value As Dictionary(Of String, String))
-            strDicErrors = value
+            objDicErrors = value
         End Set
     End Property
 
@@ -138,7 +138,7 @@ Public Class clsGroup
         strUpdateDateTime = ""
 
         ' Created here so CheckValue can clear and add without a null check.
-        strDicErrors = New Dictionary(Of String, String)
+        objDicErrors = New Dictionary(Of String, String)
     End Sub
 
     '****************************************
@@ -154,12 +154,12 @@ Public Class clsGroup
         ' the current values.
         Try
             'エラー識別変数をクリア
-            strDicErrors.Clear()
+            objDicErrors.Clear()
 
             '    .項目①入力チェック
             If strGroupName.Count > 50 Then
                 'エラーコレクションに登録
-                strDicErrors.Add("GroupName", "グループ名は５０文字以内で入力してください。")
+                objDicErrors.Add("GroupName", "グループ名は５０文字以内で入力してください。")
             End If
 
             '    .項目②入力チェック
@@ -182,14 +182,14 @@ Public Class clsGroup
                 'IsDateで日付や時刻を表す文字列であるかどうかをチェック
                 If Not IsDate(strGroupDate) Then
                     'エラーコレクションに登録
-                    strDicErrors.Add("GroupDate", "日付の形式が正しくありません。")
+                    objDicErrors.Add("GroupDate", "日付の形式が正しくありません。")
                 End If
             End If
 
             ' Lengths count characters (UTF-16 code units), not bytes.
             If strGroupMemo.Count > 255 Then
                 'エラーコレクションに登録
-                strDicErrors.Add("GroupMemo", "メモ２５５文字以内で入力してください。")
+                objDicErrors.Add("GroupMemo", "メモ２５５文字以内で入力してください。")
             End If
         Catch ex As Exception
             ' Any exception ends the checks early. DicErrors then keeps only the errors added

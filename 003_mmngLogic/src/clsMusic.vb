@@ -7,17 +7,17 @@ Public Class clsMusic
     '****************************************
     ' Member  変数
     '****************************************
-    Private intPrePlsyPos As Integer                    '前回再生位置
+    Private intPrePlayPos As Integer                    '前回再生位置
 
     '****************************************
     ' Public  変数
     '****************************************
-    Public Property PrePlsyPos As Integer
+    Public Property PrePlayPos As Integer
         Get
-            Return intPrePlsyPos
+            Return intPrePlayPos
         End Get
         Set(ByVal value As Integer)
-            intPrePlsyPos = value
+            intPrePlayPos = value
         End Set
     End Property
 

@@ -780,18 +780,18 @@ Public Class clsmmngModel
     ''' <summary>
     ''' オブジェクトリストの内容をデータに反映する
     ''' </summary>
-    ''' <param name="p_intObjectId">グループID(0:全て)</param>
+    ''' <param name="p_intGroupId">グループID(0:全て)</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function UpObjetctData(ByVal p_intObjectId As Integer) As Short
+    Public Function UpObjectData(ByVal p_intGroupId As Integer) As Short
         Dim drObject As DataRow
         Dim drPicture As DataRow
         Dim drSub As DataRow
         Dim objVideo As clsVideo
         For Each objObject As clsObject In ObjectList
-            ' The parameter is compared with each object's group ID, not its object ID. 0 writes
-            ' every object, and objects whose row no longer exists are skipped.
-            If (CDbl(objObject.GroupId) = p_intObjectId Or p_intObjectId = 0) AndAlso myobjXmlData.ObjectDataTable.Rows.Find(objObject.ObjectId) IsNot Nothing Then
+            ' Objects of the given group are written. 0 writes every object, and objects whose
+            ' row no longer exists are skipped.
+            If (CDbl(objObject.GroupId) = p_intGroupId Or p_intGroupId = 0) AndAlso myobjXmlData.ObjectDataTable.Rows.Find(objObject.ObjectId) IsNot Nothing Then
                 drObject = myobjXmlData.ObjectDataTable.Rows.Find(objObject.ObjectId)
                 drObject("OBJECT_TYPE") = objObject.ObjectType
                 drObject("OBJECT_NAME") = objObject.ObjectName
@@ -825,7 +825,7 @@ Public Class clsmmngModel
                 End If
                 If drObject("OBJECT_TYPE") = 3 Then
                     drSub = myobjXmlData.MusicDataTable.Rows.Find(objObject.ObjectId)
-                    drSub("PRE_PLAY_POS") = GetObjectToMusic(objObject).PrePlsyPos
+                    drSub("PRE_PLAY_POS") = GetObjectToMusic(objObject).PrePlayPos
                 End If
             End If
         Next
@@ -1387,7 +1387,7 @@ Public Class clsmmngModel
     ''' <param name="p_strSetKey">設定キー</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function RetuenSetValue(ByVal p_strSetKey As String) As String
+    Public Function ReturnSetValue(ByVal p_strSetKey As String) As String
         ' A missing key and an empty value both return "".
         Dim querySettings = From ST In dtSettingsDataTable.AsEnumerable
                             Where ST.Field(Of String)("設定キー") = p_strSetKey
@@ -1407,7 +1407,7 @@ Public Class clsmmngModel
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function UpSettings(ByVal p_strSetKey As String, ByVal p_strSetValue As String) As Short
-        ' Inserts or updates in both the local table and the data store, so RetuenSetValue and the
+        ' Inserts or updates in both the local table and the data store, so ReturnSetValue and the
         ' saved file agree without a reload.
         Dim blnNew As Boolean
         Dim drNew As DataRow
@@ -1685,7 +1685,7 @@ Public Class clsmmngModel
                 queryMusic = From O In New DataView(myobjXmlData.MusicDataTable).ToTable.AsEnumerable
                              Where O.Field(Of Long)("OBJECT_ID") = p_intObjectId
                 For Each drMusic As DataRow In queryMusic
-                    objMusic.PrePlsyPos = CInt(drMusic("PRE_PLAY_POS"))
+                    objMusic.PrePlayPos = CInt(drMusic("PRE_PLAY_POS"))
                 Next
                 myobjMusicList.Add(objMusic)
             End If
@@ -1715,7 +1715,7 @@ Public Class clsmmngModel
     ''' <remarks></remarks>
     Private Sub ComplementDefaultSettings()
         ' Only missing keys are added, and existing values are never overwritten. The rows go into
-        ' the data store's table, not dtSettingsDataTable, so RetuenSetValue sees these defaults
+        ' the data store's table, not dtSettingsDataTable, so ReturnSetValue sees these defaults
         ' only after SetSettingsDataTable runs again.
         Dim blnExist As Boolean = False
         Dim drNew As DataRow

@@ -17,7 +17,7 @@ Public Class DataFileTests
         Assert.Equal("旅行", objModel.Category1DataView(0)("カテゴリ名"))
         Assert.Equal(1, objModel.FreeItemDataView.Count)
         Assert.Equal("お気に入り", objModel.FreeItemDataView(0)("自由項目名称"))
-        Assert.Equal("家族の写真", objModel.RetuenSetValue("TITLE"))
+        Assert.Equal("家族の写真", objModel.ReturnSetValue("TITLE"))
         Assert.False(objModel.ModCheckData())
     End Sub
 
@@ -50,10 +50,10 @@ Public Class DataFileTests
 
         Assert.Equal(strNewPath, objReopened.OpenXmlDataFilePath)
         Assert.Equal({"京都旅行", "運動会", "未整理", "新規グループ"}, GroupNames(objReopened))
-        Assert.Equal("3", objReopened.RetuenSetValue("DISP_SIZE"))
+        Assert.Equal("3", objReopened.ReturnSetValue("DISP_SIZE"))
         ' 既存の設定値は既定値で上書きされない
-        Assert.Equal("家族の写真", objReopened.RetuenSetValue("TITLE"))
-        Assert.Equal("0", objReopened.RetuenSetValue("GROUP_SORT"))
+        Assert.Equal("家族の写真", objReopened.ReturnSetValue("TITLE"))
+        Assert.Equal("0", objReopened.ReturnSetValue("GROUP_SORT"))
         ' 動画のサムネール情報（カンマ区切り）はそのまま保存される
         objReopened.SetObjectList("2", "")
         Assert.Equal({10, 250}, objReopened.VideoList(0).ThumbNailInfo)
@@ -71,12 +71,12 @@ Public Class DataFileTests
         Dim strCopy As String = Path.Combine(Path.GetDirectoryName(strPath), "photos.xml")
         File.Copy(strPath, strCopy)
         Dim objReopened = OpenModel(strCopy)
-        Assert.Equal("photos", objReopened.RetuenSetValue("TITLE"))
-        Assert.Equal("0", objReopened.RetuenSetValue("RING_READ_END"))
-        Assert.Equal("0", objReopened.RetuenSetValue("GROUP_SORT"))
-        Assert.Equal("1", objReopened.RetuenSetValue("DISP_SIZE"))
-        Assert.Equal("0", objReopened.RetuenSetValue("GROUP_DATE_NULL_POS"))
-        Assert.Equal("0", objReopened.RetuenSetValue("ENABLE_FREEITEM1"))
+        Assert.Equal("photos", objReopened.ReturnSetValue("TITLE"))
+        Assert.Equal("0", objReopened.ReturnSetValue("RING_READ_END"))
+        Assert.Equal("0", objReopened.ReturnSetValue("GROUP_SORT"))
+        Assert.Equal("1", objReopened.ReturnSetValue("DISP_SIZE"))
+        Assert.Equal("0", objReopened.ReturnSetValue("GROUP_DATE_NULL_POS"))
+        Assert.Equal("0", objReopened.ReturnSetValue("ENABLE_FREEITEM1"))
         Assert.Equal({"新規グループ"}, GroupNames(objReopened))
     End Sub
 
@@ -85,13 +85,13 @@ Public Class DataFileTests
         Dim objModel = OpenModel(CopySample())
         objModel.UpSettings("DISP_SIZE", "0")
         objModel.UpSettings("RING_READ_END", "1")
-        Assert.Equal("0", objModel.RetuenSetValue("DISP_SIZE"))
-        Assert.Equal("1", objModel.RetuenSetValue("RING_READ_END"))
-        Assert.Equal("", objModel.RetuenSetValue("NO_SUCH_KEY"))
+        Assert.Equal("0", objModel.ReturnSetValue("DISP_SIZE"))
+        Assert.Equal("1", objModel.ReturnSetValue("RING_READ_END"))
+        Assert.Equal("", objModel.ReturnSetValue("NO_SUCH_KEY"))
 
         Dim objReopened = SaveAndReopen(objModel)
-        Assert.Equal("0", objReopened.RetuenSetValue("DISP_SIZE"))
-        Assert.Equal("1", objReopened.RetuenSetValue("RING_READ_END"))
+        Assert.Equal("0", objReopened.ReturnSetValue("DISP_SIZE"))
+        Assert.Equal("1", objReopened.ReturnSetValue("RING_READ_END"))
     End Sub
 
     <Fact>

@@ -73,7 +73,7 @@ Public Class ObjectTests
     End Sub
 
     <Fact>
-    Public Sub UpObjetctData_WritesTheEditedObjectsOfTheGroup()
+    Public Sub UpObjectData_WritesTheEditedObjectsOfTheGroup()
         Dim objModel = OpenModel(CopySample())
         objModel.SetSelectGroup(1)
         objModel.AddFileToGroup("/music/umi.mp3")
@@ -83,15 +83,15 @@ Public Class ObjectTests
         objModel.ObjectList(1).ObjectMemo = "書かれない"
         objModel.PictureList(0).Count = 5
         ' Short に収まらない再生位置
-        objModel.MusicList(0).PrePlsyPos = 40000
-        objModel.UpObjetctData(1)
+        objModel.MusicList(0).PrePlayPos = 40000
+        objModel.UpObjectData(1)
 
         Dim objReopened = SaveAndReopen(objModel)
         objReopened.SetObjectList("0", "")
         Assert.Equal({"銀閣寺", "", ""}, objReopened.ObjectList.Select(Function(O) O.ObjectMemo))
         Assert.Equal({"1", "0", "0"}, objReopened.ObjectList.Select(Function(O) O.HiddenFlag))
         Assert.Equal(5, objReopened.PictureList(0).Count)
-        Assert.Equal(40000, objReopened.MusicList(0).PrePlsyPos)
+        Assert.Equal(40000, objReopened.MusicList(0).PrePlayPos)
     End Sub
 
     <Fact>

@@ -154,7 +154,7 @@ Public Class clsVMDataMenteWindows
         Dim intFor As Integer
         Dim intLoop As Integer
 
-        strTitle = objMmngModel.RetuenSetValue("TITLE")
+        strTitle = objMmngModel.ReturnSetValue("TITLE")
         OnPropertyChanged("Title")
 
         'F11区分一覧作成
@@ -204,7 +204,7 @@ Public Class clsVMDataMenteWindows
         End If
 
         'リングの読込終端を表示
-        If objMmngModel.RetuenSetValue("RING_READ_END") = "1" Then
+        If objMmngModel.ReturnSetValue("RING_READ_END") = "1" Then
             blnRingReadEnd = True
         Else
             blnRingReadEnd = False
@@ -212,33 +212,33 @@ Public Class clsVMDataMenteWindows
         OnPropertyChanged("RingReadEnd")
 
         'グルーop区分並び順を設定
-        If objMmngModel.RetuenSetValue("GROUP_SORT") = "" Then
+        If objMmngModel.ReturnSetValue("GROUP_SORT") = "" Then
             intGroupDispSortIndex = 0
         Else
             ' The stored text is converted to Short implicitly. Empty text is handled above, and
             ' non-numeric text throws here.
-            intGroupDispSortIndex = objMmngModel.RetuenSetValue("GROUP_SORT")
+            intGroupDispSortIndex = objMmngModel.ReturnSetValue("GROUP_SORT")
         End If
         OnPropertyChanged("GroupDispSortIndex")
 
         'グルーop区分表示サイズを設定
-        If objMmngModel.RetuenSetValue("DISP_SIZE") = "" Then
+        If objMmngModel.ReturnSetValue("DISP_SIZE") = "" Then
             intDispSizeIndex = 0
         Else
-            intDispSizeIndex = objMmngModel.RetuenSetValue("DISP_SIZE")
+            intDispSizeIndex = objMmngModel.ReturnSetValue("DISP_SIZE")
         End If
         OnPropertyChanged("DispSizeIndex")
 
         'グループコンボボックス検索時日付NULL位置
-        If objMmngModel.RetuenSetValue("GROUP_DATE_NULL_POS") = "" Then
+        If objMmngModel.ReturnSetValue("GROUP_DATE_NULL_POS") = "" Then
             intGroupDateNullPos = 0
         Else
-            intGroupDateNullPos = objMmngModel.RetuenSetValue("GROUP_DATE_NULL_POS")
+            intGroupDateNullPos = objMmngModel.ReturnSetValue("GROUP_DATE_NULL_POS")
         End If
         OnPropertyChanged("GroupDateNullPos")
 
         '自由項目１の使用フラグをセット
-        If objMmngModel.RetuenSetValue("ENABLE_FREEITEM1") = "" Or objMmngModel.RetuenSetValue("ENABLE_FREEITEM1") = "0" Then
+        If objMmngModel.ReturnSetValue("ENABLE_FREEITEM1") = "" Or objMmngModel.ReturnSetValue("ENABLE_FREEITEM1") = "0" Then
             blnEnableFreeitem1 = False
         Else
             blnEnableFreeitem1 = True
@@ -262,13 +262,13 @@ Public Class clsVMDataMenteWindows
         If ocCategory1.Count = 0 Then
             intSortNo = 1
         Else
-            Dim einmaxrSortNo = From r In ocCategory1 Order By r.SortNo Descending
+            Dim queryMaxSortNo = From r In ocCategory1 Order By r.SortNo Descending
             ' The query is ordered descending, so its first element holds the maximum, and the
             ' loop leaves after it.
-            For Each einmaxrSortNo1 In einmaxrSortNo
-                intSortNo = einmaxrSortNo1.SortNo + 1
+            For Each rMaxSortNo In queryMaxSortNo
+                intSortNo = rMaxSortNo.SortNo + 1
                 Exit For
-            Next einmaxrSortNo1
+            Next rMaxSortNo
         End If
 
         Dim objCategory1Row As New clsCategory1Row
@@ -416,11 +416,11 @@ Public Class clsVMDataMenteWindows
         If ocFreeItem.Count = 0 Then
             intSortNo = 1
         Else
-            Dim einmaxrSortNo = From r In ocFreeItem Order By r.SortNo Descending
-            For Each einmaxrSortNo1 In einmaxrSortNo
-                intSortNo = einmaxrSortNo1.SortNo + 1
+            Dim queryMaxSortNo = From r In ocFreeItem Order By r.SortNo Descending
+            For Each rMaxSortNo In queryMaxSortNo
+                intSortNo = rMaxSortNo.SortNo + 1
                 Exit For
-            Next einmaxrSortNo1
+            Next rMaxSortNo
         End If
 
         Dim objFreeItemRow As New clsFreeItemRow
