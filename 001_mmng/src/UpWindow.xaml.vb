@@ -35,9 +35,6 @@ Partial Public Class UpWindow
         Me.blnSldDrag = False
 
         Me.blnSldVideoPrgValChangeEnable = True
-
-        If Me.objVMUpWindow.DispPlayTab() Then
-        End If
     End Sub
 
     Private Sub UpWindowPicture_Loaded()

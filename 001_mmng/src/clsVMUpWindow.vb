@@ -169,7 +169,6 @@ Public Class clsVMUpWindow
         Dim fn As New FileNode(p_strFilePath, objMmngModel)
         fn.ImageAngle = p_intAngle
         objFileNodeList.Add(fn)
-        Exit Sub
     End Sub
 
     '-------------------------
@@ -192,26 +191,16 @@ Public Class clsVMUpWindow
             Select Case objFileNodeList.Item(CInt(intCurrentDispIndex)).ImageAngle
                 Case 90
                     bmimgDisp.Rotation = System.Windows.Media.Imaging.Rotation.Rotate90
-                    Exit Select
 
                 Case 180
                     bmimgDisp.Rotation = System.Windows.Media.Imaging.Rotation.Rotate180
-
-
-                    Exit Select
                 Case 270
                     bmimgDisp.Rotation = System.Windows.Media.Imaging.Rotation.Rotate270
-
-                    Exit Select
                 Case Else
                     bmimgDisp.Rotation = System.Windows.Media.Imaging.Rotation.Rotate0
-
-
-                    Exit Select
             End Select
 
             bmimgDisp.EndInit()
-            imgFileImg.Source = bmimgDisp
             imgFileImg.Source = bmimgDisp
             OnPropertyChanged("FileImg")
             OnPropertyChanged("FileUri")
@@ -311,9 +300,6 @@ Public Class clsVMUpWindow
         '表示対象のファイルが「プレビュー」か「動画プレイヤー」か、拡張子より判断して設定する
         SetDispPlayTab()
 
-
-        Exit Sub
-
     End Sub
 
     '-------------------------
@@ -321,9 +307,9 @@ Public Class clsVMUpWindow
     '-------------------------
     Public Sub SetDispPlayTab()
         ' "opencv" files select the player tab. Every other method selects the preview tab.
-        Dim DispMethod As String = objMmngModel.GetDispMethodByExt(New System.IO.FileInfo(objFileNodeList.Item(CInt(intCurrentDispIndex)).FullPath).Extension)
+        Dim strDispMethod As String = objMmngModel.GetDispMethodByExt(New System.IO.FileInfo(objFileNodeList.Item(CInt(intCurrentDispIndex)).FullPath).Extension)
 
-        If DispMethod = "opencv" Then
+        If strDispMethod = "opencv" Then
             blnDispPlayTab = True
             blnPlayerTabIsSelected = True
             blnPreviewTabIsSelected = False

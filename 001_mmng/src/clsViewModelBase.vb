@@ -34,8 +34,6 @@ Public Class clsViewModelBase
     '/// <param name="propertyName">The name of the property.</param>
     '/// <returns></returns>
     Public Function GetErrors(p_strPropertyName As String) As IEnumerable Implements INotifyDataErrorInfo.GetErrors
-        Dim errorsForName As List(Of String) = Nothing
-
         ' A null, empty or unknown property name gets Nothing rather than an empty list.
         If (String.IsNullOrEmpty(p_strPropertyName) OrElse Not Me.errors.ContainsKey(p_strPropertyName)) Then Return Nothing
 

@@ -353,7 +353,7 @@ Public Class clsDataAccess
     '''指定されたXMLファイルをロードして各DataTableを作成します
     ''' </summary>
     ''' <param name="p_strXmlPath">XMLファイル名</param>
-    Public Function ReadData(ByVal p_strXmlPath) As Boolean
+    Public Function ReadData(ByVal p_strXmlPath As String) As Boolean
 
 
         'XMLデータの読み込み
@@ -361,7 +361,7 @@ Public Class clsDataAccess
         Dim l_xeMain As XElement
 
         ' Returns True when every section has been loaded. On False, ErrMessage holds the reason.
-        strXmlPath = CStr(p_strXmlPath)
+        strXmlPath = p_strXmlPath
         'データテーブルがある場合はクリアする
         dtGroup.Rows.Clear()
         dtObject.Rows.Clear()
@@ -652,7 +652,7 @@ Public Class clsDataAccess
     ''' <summary>
     ''' データベースの現在作成されている情報でXMLファイルを更新する
     ''' </summary>
-    Public Function Preserve()
+    Public Function Preserve() As Short
         ' Writes to the current XmlPath. ReadData or the property must have set it first.
         Dim ret As Short
         ret = DataPreserve()
@@ -688,7 +688,6 @@ Public Class clsDataAccess
 
         ' The whole document is built in memory before the file is opened. A failure while
         ' building therefore leaves the existing file untouched.
-        Dim sw As System.IO.StreamWriter
         Dim doc As XDocument = New XDocument()
         doc.Declaration = New XDeclaration("1.0", "utf-8", Nothing)
         Try
@@ -963,9 +962,8 @@ Public Class clsDataAccess
         Try
             ' This overwrites any existing file and writes UTF-8, which matches the declared
             ' encoding.
-            sw = New System.IO.StreamWriter(strXmlPath)
             ' 書き込みでエラーが発生してもファイルを閉じる
-            Using sw
+            Using sw As New System.IO.StreamWriter(strXmlPath)
                 ' The declaration is written separately because XDocument.ToString leaves it out.
                 sw.Write(doc.Declaration)
                 sw.Write(doc.ToString())

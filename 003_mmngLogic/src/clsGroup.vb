@@ -10,7 +10,7 @@ Public Class clsGroup
     '****************************************
     ' Member  変数
     '****************************************
-    Private intGroupId As String                        'グループID
+    Private intGroupId As Integer                       'グループID
     Private strGroupName As String                      'グループ名
     Private strGroupDate As String                      'グループ日付
     Private intGroupCategoryId1 As Integer              '分類１
@@ -29,8 +29,6 @@ Public Class clsGroup
     '****************************************
     Public Property GroupId As Integer
         Get
-            ' The backing field is a String, so each get and set converts implicitly between
-            ' Integer and String.
             Return intGroupId
         End Get
         Set(ByVal value As Integer)

@@ -1,6 +1,4 @@
-Imports System.Data.OleDb
 Imports mmngDataAccess
-Imports Microsoft.VisualBasic.Devices
 
 ''' <summary>
 ''' Scans the chosen folders, gathers files not yet registered into dtImportFiles, and then adds

@@ -303,7 +303,7 @@ Public Class clsmmngModel
         ' Missing default settings are added to the data store before writing, so every saved file
         ' carries them.
         ComplementDefaultSettings()
-        Return CShort(myobjXmlData.Preserve())
+        Return myobjXmlData.Preserve()
     End Function
 
     ''' <summary>
@@ -861,9 +861,8 @@ Public Class clsmmngModel
     ''' <remarks></remarks>
     Public Function GetObjectToPicture(ByVal p_objObject As clsObject) As clsPicture
         ' Returns the first picture with the same object ID, or Nothing.
-        Dim objPicture As clsPicture = New clsPicture
         Dim queryPicture As IEnumerable(Of clsPicture) = From P In PictureList Where P.ObjectId = p_objObject.ObjectId
-        For Each objPicture In queryPicture
+        For Each objPicture As clsPicture In queryPicture
             Return objPicture
         Next
         Return Nothing
@@ -877,9 +876,8 @@ Public Class clsmmngModel
     ''' <remarks></remarks>
     Public Function GetObjectToVideo(ByVal p_objObject As clsObject) As clsVideo
         ' Returns the first video with the same object ID, or Nothing.
-        Dim objVideo As clsVideo = New clsVideo
         Dim queryVideo As IEnumerable(Of clsVideo) = From V In VideoList Where V.ObjectId = p_objObject.ObjectId
-        For Each objVideo In queryVideo
+        For Each objVideo As clsVideo In queryVideo
             Return objVideo
         Next
         Return Nothing
@@ -975,33 +973,33 @@ Public Class clsmmngModel
     ''' <param name="p_intObjectId">オブジェクトID</param>
     ''' <remarks></remarks>
     Public Sub DelObjectFromGroup(ByVal p_intObjectId As Long)
-        Dim strObjectType As String
+        Dim intObjectType As Short
         Dim objMusic As clsMusic
         Dim objObject As clsObject = New clsObject
         Dim objPicture As clsPicture = New clsPicture
         Dim objVideo As clsVideo = New clsVideo
         objMusic = New clsMusic
-        strObjectType = CStr(0)
+        intObjectType = 0
 
         ' The object is looked up in ObjectList, not in the data store, so an item that is not
         ' loaded into the lists is left untouched.
         Dim queryObject As IEnumerable(Of clsObject) = From O In myobjObjectList Where O.ObjectId = p_intObjectId
         For Each objItem As clsObject In queryObject
-            strObjectType = CStr(CInt(objItem.ObjectType))
-            If CDbl(strObjectType) = 1 Then
+            intObjectType = objItem.ObjectType
+            If intObjectType = 1 Then
                 ' The type row is removed before the object row, and both are only marked deleted.
                 myobjXmlData.PictureDataTable.Rows.Find(p_intObjectId).Delete()
                 Dim queryPicture As IEnumerable(Of clsPicture) = From P In myobjPictureList Where P.ObjectId = p_intObjectId
                 For Each objPictureItem As clsPicture In queryPicture
                     objPicture = objPictureItem
                 Next
-            ElseIf CDbl(strObjectType) = 2 Then
+            ElseIf intObjectType = 2 Then
                 myobjXmlData.VideoDataTable.Rows.Find(p_intObjectId).Delete()
                 Dim queryVideo As IEnumerable(Of clsVideo) = From V In myobjVideoList Where V.ObjectId = p_intObjectId
                 For Each objVideoItem As clsVideo In queryVideo
                     objVideo = objVideoItem
                 Next
-            ElseIf CDbl(strObjectType) = 3 Then
+            ElseIf intObjectType = 3 Then
                 myobjXmlData.MusicDataTable.Rows.Find(p_intObjectId).Delete()
                 Dim queryMusic As IEnumerable(Of clsMusic) = From M In myobjMusicList Where M.ObjectId = p_intObjectId
                 For Each objMusicItem As clsMusic In queryMusic
@@ -1014,11 +1012,11 @@ Public Class clsmmngModel
 
         ' List entries are removed after the loop. The query enumerates myobjObjectList lazily,
         ' and changing the list inside the loop would throw.
-        If CDbl(strObjectType) = 1 Then
+        If intObjectType = 1 Then
             myobjPictureList.Remove(objPicture)
-        ElseIf CDbl(strObjectType) = 2 Then
+        ElseIf intObjectType = 2 Then
             myobjVideoList.Remove(objVideo)
-        ElseIf CDbl(strObjectType) = 3 Then
+        ElseIf intObjectType = 3 Then
             myobjMusicList.Remove(objMusic)
         End If
         myobjObjectList.Remove(objObject)
@@ -1295,7 +1293,7 @@ Public Class clsmmngModel
                             Order By C.Field(Of Integer)("FREE_ITEM_ID") Descending
         intNewId = 1
         For Each drFreeItem As DataRow In queryFreeItem
-            intNewId = CInt(CLng(drFreeItem("FREE_ITEM_ID")) + 1)
+            intNewId = CInt(drFreeItem("FREE_ITEM_ID")) + 1
             Exit For
         Next
         Return intNewId
@@ -1665,7 +1663,7 @@ Public Class clsmmngModel
                     ' must be numeric and fit in Int32.
                     arrThumbNailInfo = strThumbNailInfo.Split(","c)
                     For intIdx As Integer = 0 To arrThumbNailInfo.Count - 1
-                        objVideo.ThumbNailInfo.Add(CInt(CLng(arrThumbNailInfo(intIdx))))
+                        objVideo.ThumbNailInfo.Add(CInt(arrThumbNailInfo(intIdx)))
                     Next
                 Next
                 myobjVideoList.Add(objVideo)
