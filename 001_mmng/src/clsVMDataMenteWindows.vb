@@ -211,7 +211,7 @@ Public Class clsVMDataMenteWindows
         End If
         OnPropertyChanged("RingReadEnd")
 
-        'グルーop区分並び順を設定
+        'グループ区分並び順を設定
         If objMmngModel.ReturnSetValue("GROUP_SORT") = "" Then
             intGroupDispSortIndex = 0
         Else
@@ -221,7 +221,7 @@ Public Class clsVMDataMenteWindows
         End If
         OnPropertyChanged("GroupDispSortIndex")
 
-        'グルーop区分表示サイズを設定
+        'グループ区分表示サイズを設定
         If objMmngModel.ReturnSetValue("DISP_SIZE") = "" Then
             intDispSizeIndex = 0
         Else

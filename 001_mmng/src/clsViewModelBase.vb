@@ -9,7 +9,7 @@ Public Class clsViewModelBase
     Implements INotifyPropertyChanged
     Implements INotifyDataErrorInfo
 
-    'ф╗ецЫ┤х╝Пш│ЗцЦЩцЫ┤цЦ░щАЪчЯе
+    'プロパティ変更通知
     Public Event PropertyChanged As PropertyChangedEventHandler _
     Implements INotifyPropertyChanged.PropertyChanged
 
@@ -24,7 +24,7 @@ Public Class clsViewModelBase
 
     '    ' Holds a list of errors for all proeprties in the class.
     Private errors As New Dictionary(Of String, List(Of String))()
-    'wpf раДчд║х╕╕чФия╝МчбоцЦнцЩВф║ЛхЛХя╝ЙхС│
+    'エラー変更通知（WPF が購読する）
     Private Event evtErrorsChanged As EventHandler(Of DataErrorsChangedEventArgs) Implements INotifyDataErrorInfo.ErrorsChanged
     '/// <summary>
     '/// Being implemented just like in the post.

@@ -1222,8 +1222,7 @@ Public Class clsmmngModel
             If drTarget("ソート") = dtCategory1Table.Rows.Count Then
                 Return 0
             End If
-            ' Sort values are strings in the local table, hence the quoted filter. Under Option
-            ' Strict Off the + 1 below is numeric, so "2" becomes 3.
+            ' ソート is Int32, so the quoted value in the filter is read as a number.
             drOther = dtCategory1Table.Select("ソート='" & (CInt(drTarget("ソート")) + 1) & "'")(0)
             drTarget("ソート") = drTarget("ソート") + 1
             drOther("ソート") = drTarget("ソート") - 1
