@@ -174,9 +174,9 @@ Public Class clsDataAccess
 
         ' A primary key column rejects nulls and duplicates, so a repeated or missing GROUP_ID in
         ' the file makes the whole read fail.
-        Dim PrimaryKeyColumsG(0) As DataColumn
-        PrimaryKeyColumsG(0) = colGROUP_ID
-        dtGroup.PrimaryKey = PrimaryKeyColumsG
+        Dim PrimaryKeyColumnsG(0) As DataColumn
+        PrimaryKeyColumnsG(0) = colGROUP_ID
+        dtGroup.PrimaryKey = PrimaryKeyColumnsG
         '================================
         'オブジェクトデータテーブルの項目設定
         '================================
@@ -203,9 +203,9 @@ Public Class clsDataAccess
         dtObject.Columns.Add(colEVAL)
         dtObject.Columns.Add(colGROUP_ID_OB)
 
-        Dim PrimaryKeyColumsO(0) As DataColumn
-        PrimaryKeyColumsO(0) = colOBJECT_ID
-        dtObject.PrimaryKey = PrimaryKeyColumsO
+        Dim PrimaryKeyColumnsO(0) As DataColumn
+        PrimaryKeyColumnsO(0) = colOBJECT_ID
+        dtObject.PrimaryKey = PrimaryKeyColumnsO
         '================================
         'ピクチャーデータテーブルの項目設定
         '================================
@@ -215,9 +215,9 @@ Public Class clsDataAccess
         dtPicture.Columns.Add(colP_OBJECT_ID)
         dtPicture.Columns.Add(colPRINT_COUNT)
 
-        Dim PrimaryKeyColumsP(0) As DataColumn
-        PrimaryKeyColumsP(0) = colP_OBJECT_ID
-        dtPicture.PrimaryKey = PrimaryKeyColumsP
+        Dim PrimaryKeyColumnsP(0) As DataColumn
+        PrimaryKeyColumnsP(0) = colP_OBJECT_ID
+        dtPicture.PrimaryKey = PrimaryKeyColumnsP
         '================================
         'ビデオデータテーブルの項目設定
         '================================
@@ -227,9 +227,9 @@ Public Class clsDataAccess
         dtVideo.Columns.Add(colV_OBJECT_ID)
         dtVideo.Columns.Add(colTHUMBNAIL_INFO)
 
-        Dim PrimaryKeyColumsV(0) As DataColumn
-        PrimaryKeyColumsV(0) = colV_OBJECT_ID
-        dtVideo.PrimaryKey = PrimaryKeyColumsV
+        Dim PrimaryKeyColumnsV(0) As DataColumn
+        PrimaryKeyColumnsV(0) = colV_OBJECT_ID
+        dtVideo.PrimaryKey = PrimaryKeyColumnsV
         '================================
         'オーディオデータテーブルの項目設定
         '================================
@@ -239,9 +239,9 @@ Public Class clsDataAccess
         dtMusic.Columns.Add(colM_OBJECT_ID)
         dtMusic.Columns.Add(colPRE_PLAY_POS)
 
-        Dim PrimaryKeyColumsM(0) As DataColumn
-        PrimaryKeyColumsM(0) = colM_OBJECT_ID
-        dtMusic.PrimaryKey = PrimaryKeyColumsM
+        Dim PrimaryKeyColumnsM(0) As DataColumn
+        PrimaryKeyColumnsM(0) = colM_OBJECT_ID
+        dtMusic.PrimaryKey = PrimaryKeyColumnsM
         '================================
         '再生リストデータテーブルの項目設定
         '================================
@@ -256,10 +256,10 @@ Public Class clsDataAccess
 
         ' With a two-column key, one object can appear only once in a given playlist, but it can
         ' appear in several playlists.
-        Dim PrimaryKeyColumsPL(1) As DataColumn
-        PrimaryKeyColumsPL(0) = colPLAY_LIST_ID
-        PrimaryKeyColumsPL(1) = colPL_OBJECT_ID
-        dtPlayList.PrimaryKey = PrimaryKeyColumsPL
+        Dim PrimaryKeyColumnsPL(1) As DataColumn
+        PrimaryKeyColumnsPL(0) = colPLAY_LIST_ID
+        PrimaryKeyColumnsPL(1) = colPL_OBJECT_ID
+        dtPlayList.PrimaryKey = PrimaryKeyColumnsPL
         '================================
         '自動インポートデータテーブルの項目設定
         '================================
@@ -272,9 +272,9 @@ Public Class clsDataAccess
 
         ' The key is compared by the table's CaseSensitive setting, which is false by default.
         ' Paths that differ only in letter case therefore count as duplicates.
-        Dim PrimaryKeyColumsAI(0) As DataColumn
-        PrimaryKeyColumsAI(0) = colIMPORT_PATH
-        dtAutoImport.PrimaryKey = PrimaryKeyColumsAI
+        Dim PrimaryKeyColumnsAI(0) As DataColumn
+        PrimaryKeyColumnsAI(0) = colIMPORT_PATH
+        dtAutoImport.PrimaryKey = PrimaryKeyColumnsAI
         '================================
         'カテゴリーデータテーブルの項目設定
         '================================
@@ -289,10 +289,10 @@ Public Class clsDataAccess
 
         ' The key is the pair of kind and ID, so the same GROUP_CATEGORY_ID can be used under
         ' different kinds.
-        Dim PrimaryKeyColumsC(1) As DataColumn
-        PrimaryKeyColumsC(0) = colGROUP_CATEGORY_KIND
-        PrimaryKeyColumsC(1) = colGROUP_CATEGORY_ID
-        dtCategory.PrimaryKey = PrimaryKeyColumsC
+        Dim PrimaryKeyColumnsC(1) As DataColumn
+        PrimaryKeyColumnsC(0) = colGROUP_CATEGORY_KIND
+        PrimaryKeyColumnsC(1) = colGROUP_CATEGORY_ID
+        dtCategory.PrimaryKey = PrimaryKeyColumnsC
 
         '================================
         'フリー項目データテーブルの項目設定
@@ -304,9 +304,9 @@ Public Class clsDataAccess
         dtFreeItem.Columns.Add(colFREE_ITEM_NAME)
         dtFreeItem.Columns.Add(colSORT_NO_F)
 
-        Dim PrimaryKeyColumsF(0) As DataColumn
-        PrimaryKeyColumsF(0) = colFREE_ITEM_ID_F
-        dtFreeItem.PrimaryKey = PrimaryKeyColumsF
+        Dim PrimaryKeyColumnsF(0) As DataColumn
+        PrimaryKeyColumnsF(0) = colFREE_ITEM_ID_F
+        dtFreeItem.PrimaryKey = PrimaryKeyColumnsF
         '================================
         '持ち主データテーブルの項目設定
         '================================
@@ -317,9 +317,9 @@ Public Class clsDataAccess
         dtOwner.Columns.Add(colOWNER_NAME)
         dtOwner.Columns.Add(colSORT_NO_O)
 
-        Dim PrimaryKeyColumsOW(0) As DataColumn
-        PrimaryKeyColumsOW(0) = colOWNER_ID_O
-        dtOwner.PrimaryKey = PrimaryKeyColumsOW
+        Dim PrimaryKeyColumnsOW(0) As DataColumn
+        PrimaryKeyColumnsOW(0) = colOWNER_ID_O
+        dtOwner.PrimaryKey = PrimaryKeyColumnsOW
         '================================
         '再生リスト　マスタデータテーブルの項目設定
         '================================
@@ -330,9 +330,9 @@ Public Class clsDataAccess
         dtPlayListMst.Columns.Add(colPLAY_LIST_NAME)
         dtPlayListMst.Columns.Add(colSORT_NO_pl)
 
-        Dim PrimaryKeyColumsPM(0) As DataColumn
-        PrimaryKeyColumsPM(0) = colPLAY_LIST_ID_M
-        dtPlayListMst.PrimaryKey = PrimaryKeyColumsPM
+        Dim PrimaryKeyColumnsPM(0) As DataColumn
+        PrimaryKeyColumnsPM(0) = colPLAY_LIST_ID_M
+        dtPlayListMst.PrimaryKey = PrimaryKeyColumnsPM
 
         '================================
         '設定データテーブルの項目設定
@@ -344,9 +344,9 @@ Public Class clsDataAccess
 
         ' SET_KEY is compared case-insensitively by default, as with IMPORT_PATH. Two keys that
         ' differ only in case cannot both be loaded.
-        Dim PrimaryKeyColumsS(0) As DataColumn
-        PrimaryKeyColumsS(0) = colSET_KEY
-        dtSettings.PrimaryKey = PrimaryKeyColumsS
+        Dim PrimaryKeyColumnsS(0) As DataColumn
+        PrimaryKeyColumnsS(0) = colSET_KEY
+        dtSettings.PrimaryKey = PrimaryKeyColumnsS
     End Sub
 
     ''' <summary>

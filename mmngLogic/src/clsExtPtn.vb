@@ -14,7 +14,7 @@ Public Class clsExtPtn
     '****************************************
     Private strExt As String            '拡張子
     Private strType As String           'タイプ（画像、動画など）
-    Private strProcPtn As String        '処理パターン（新規のみ、更新のみ新規など）
+    Private strProcPtn As String        '処理パターン（表示方法 uri、opencv、music）
 
     '****************************************
     ' Public  変数
